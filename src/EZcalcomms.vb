@@ -173,7 +173,7 @@ Module EZcalComms
                 FindTheHid()
 
             Catch Except As Exception
-                Hid.DisplayException(FrmMain.Name, Except)
+                FrmMain.DisplayException(FrmMain.Name, Except)
                 Throw
             End Try
         End If

@@ -21,6 +21,7 @@ Public Class FrmDebug
     ''' is False, so a late reply cannot recolour buttons after a new click.
     ''' </summary>
     Dim DebugWaitingForReply As Boolean = False
+    Const vbKeyBack As Integer = 8, vbKeyReturn As Integer = 13, vbKey0 As Integer = 48, vbKey9 As Integer = 57, vbKeyA As Integer = 65, vbKeyF As Integer = 70
 
     Private Sub FrmDebug_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim h, w As Integer

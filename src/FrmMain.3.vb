@@ -8,8 +8,6 @@ Imports Microsoft.VisualBasic.ApplicationServices
 Partial Friend Class FrmMain
     Inherits Form
 
-    Private Const ButtonsPressedESC As Integer = &H20
-
     Private Sub Startup()
         Dim winposx As Integer
         Dim winposy As Integer

@@ -202,7 +202,7 @@ Partial Friend Class FrmMain
                     Else
                         MyMarshalToForm("FinishTheSAVE", "")
                         ' Cleared so the next save waits for a fresh changeable fetch.
-                        Volatile.Write(Of Boolean)(FetchAllChangeableDone, False)
+                        Volatile.Write(FetchAllChangeableDone, False)
                         SAVEpending = False
                         SAVEwithcontrol = False
                     End If
@@ -272,27 +272,27 @@ Partial Friend Class FrmMain
                 End Select
             End If
 
-            If Volatile.Read(Of Integer)(ModelDumpState) = 1000 Then
+            If Volatile.Read(ModelDumpState) = 1000 Then
                 messagenumber = "MODELDUMP FINISHED, COUNT=" & ModelDumpFetchCount.ToString
                 If ModelDumpSeesUnknown Then messagenumber &= vbCrLf & "WARNING: NOT ALL VALUES PROPERLY FETCHED!"
                 FrmMessagePopupText = messagenumber
                 RefetchMenusFlag = 0
                 ' Moving to 1001 makes the finish report appear once.
-                Volatile.Write(Of Integer)(ModelDumpState, 1001)
+                Volatile.Write(ModelDumpState, 1001)
             End If
 
 
             ' 100 reports success only after all clone data is fetched. Any other value above 99
             ' is a failure code. CloneReportState limits each report to once.
-            If CloneFetchState > 99 And Not Volatile.Read(Of Boolean)(CloneReportState) Then
+            If CloneFetchState > 99 And Not Volatile.Read(CloneReportState) Then
                 If CloneFetchState = 100 Then
                     If CloneDataMaxAllFetched Then
                         MyMarshalToForm("AddItemToListBox", "CLONEFETCH COMPLETED")
-                        Volatile.Write(Of Boolean)(CloneReportState, True)
+                        Volatile.Write(CloneReportState, True)
                     End If
                 Else
                     MyMarshalToForm("AddItemToListBox", "CLONEFETCH FAILED (CODE=" & CloneFetchState.ToString & ")")
-                    Volatile.Write(Of Boolean)(CloneReportState, True)
+                    Volatile.Write(CloneReportState, True)
                 End If
             End If
 
