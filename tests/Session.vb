@@ -1,0 +1,172 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Threading
+
+''' <summary>
+''' One run of the program as its users start it: My.Application on a UI thread of its own, with
+''' the HID stand-in's folder pointed at a fresh folder where the device stand-in (stubs/ezcal-start)
+''' plugs in zero, one or two adapters. Tests act on the running forms from their own thread through
+''' Ui/Post, and wait for what the program's own timers and workers do.
+''' </summary>
+Public NotInheritable Class Session
+    Implements IDisposable
+
+    Public Shared ReadOnly Root As String = FindRoot()
+    Public Shared ReadOnly StartupPath As String = Path.GetDirectoryName(GetType(GenericHid.FrmMain).Assembly.Location)
+    Public ReadOnly HidFolder As String = Path.Combine(Path.GetTempPath(), "ezpgt-test-" & Guid.NewGuid().ToString("N"))
+    Friend Main As GenericHid.FrmMain
+    Private Device As Process
+    Private UiThread As Thread
+
+    ''' <summary>adapters: Nothing for no adapter, "" for one EZcal Max, or an ezcal-start option.</summary>
+    Public Sub New(Optional ByVal adapters As String = "", Optional ByVal fresh As Boolean = True)
+        If fresh Then
+            For Each folder As String In {"MENUFILES", "DATA_DEFAULT"}
+                If Directory.Exists(Path.Combine(StartupPath, folder)) Then Directory.Delete(Path.Combine(StartupPath, folder), True)
+            Next
+        End If
+        Environment.SetEnvironmentVariable("EZPGT_HID_DIR", HidFolder)
+        Directory.CreateDirectory(HidFolder)
+        If adapters IsNot Nothing Then PlugIn(adapters)
+        Start()
+    End Sub
+
+    Private Shared Function FindRoot() As String
+        Dim folder As String = Path.GetDirectoryName(GetType(Session).Assembly.Location)
+        While Not File.Exists(Path.Combine(folder, "stubs", "ezcal-start"))
+            folder = Path.GetDirectoryName(folder)
+        End While
+        Return folder
+    End Function
+
+    Private Sub PlugIn(ByVal adapters As String)
+        Dim info As New ProcessStartInfo("bash", """" & Path.Combine(Root, "stubs", "ezcal-start") & """ " & adapters) With {.UseShellExecute = False}
+        info.EnvironmentVariables("EZPGT_HID_DIR") = HidFolder
+        Device = Process.Start(info)
+        Dim nodes As Integer = If(adapters = "--two", 2, 1)
+        WaitFor(Function() Directory.GetFileSystemEntries(HidFolder).Length >= nodes, "the adapter stand-in", False)
+        Thread.Sleep(500)
+    End Sub
+
+    ''' <summary>Starts the program: My.Application makes FrmMain, loads and shows it.</summary>
+    Public Sub Start()
+        UiThread = New Thread(Sub() GenericHid.My.MyProject.Application.Run(New String() {}))
+        UiThread.SetApartmentState(ApartmentState.STA)
+        UiThread.IsBackground = True
+        UiThread.Start()
+        WaitFor(Function()
+                    Main = Application.OpenForms.OfType(Of GenericHid.FrmMain)().FirstOrDefault(Function(f) Not f.IsDisposed)
+                    Return Main IsNot Nothing AndAlso Main.IsHandleCreated
+                End Function, "the main window", False)
+    End Sub
+
+    ''' <summary>Closes the main window as the user does and waits for the program to end.</summary>
+    Public Sub Close()
+        If Main Is Nothing Then Return
+        Dim closing As GenericHid.FrmMain = Main
+        Post(Sub() closing.Close())
+        WaitFor(Function() closing.IsDisposed, "the program to close", False)
+        UiThread.Join(2000)
+        Main = Nothing
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Close()
+        If Device IsNot Nothing AndAlso Not Device.HasExited Then
+            Process.Start("kill", Device.Id.ToString()).WaitForExit()
+            Device.WaitForExit(10000)
+        End If
+        If Directory.Exists(HidFolder) Then Directory.Delete(HidFolder, True)
+    End Sub
+
+    ''' <summary>Runs on the UI thread and waits for it.</summary>
+    Public Function Ui(Of T)(ByVal f As Func(Of T)) As T
+        Return CType(Main.Invoke(f), T)
+    End Function
+
+    Public Sub Ui(ByVal a As Action)
+        Main.Invoke(a)
+    End Sub
+
+    ''' <summary>Queues on the UI thread without waiting, for actions that open a modal window.</summary>
+    Public Sub Post(ByVal a As Action)
+        Main.BeginInvoke(a)
+    End Sub
+
+    Public Sub WaitFor(ByVal condition As Func(Of Boolean), ByVal what As String, Optional ByVal onUi As Boolean = True, Optional ByVal seconds As Integer = 60)
+        Dim deadline As Date = Date.Now.AddSeconds(seconds)
+        Do
+            If If(onUi, Ui(condition), condition()) Then Return
+            If Date.Now > deadline Then Throw New TimeoutException("waited " & seconds.ToString() & " s for " & what)
+            Thread.Sleep(100)
+        Loop
+    End Sub
+
+    ''' <summary>Waits until the comms reach the steady data fetch with the trees filled.</summary>
+    Public Sub WaitConnected()
+        WaitFor(Function() GenericHid.EZcalComms.EZCOMMSstate >= 210 AndAlso Main.TreeViewMainDiags.Nodes.Count > 0, "the connection and the trees", True, 90)
+    End Sub
+
+    ''' <summary>Waits for an open window with this title (on any thread) and returns it.</summary>
+    Public Function WaitForWindow(ByVal title As String, Optional ByVal seconds As Integer = 30) As Form
+        Dim found As Form = Nothing
+        WaitFor(Function()
+                    Try
+                        found = Application.OpenForms.Cast(Of Form)().ToList().FirstOrDefault(Function(f) Not f.IsDisposed AndAlso f.Visible AndAlso CStr(f.Invoke(Function() f.Text)) = title)
+                    Catch ex As InvalidOperationException
+                    End Try
+                    Return found IsNot Nothing
+                End Function, "window " & title, False, seconds)
+        Return found
+    End Function
+
+    ''' <summary>In a window found by WaitForWindow: types into its first text box when text is given,
+    ''' then clicks the button whose caption is button.</summary>
+    Public Shared Sub Answer(ByVal window As Form, ByVal button As String, Optional ByVal text As String = Nothing)
+        window.Invoke(Sub()
+                          Dim all As List(Of Control) = AllControls(window)
+                          If text IsNot Nothing Then all.OfType(Of TextBox)().First().Text = text
+                          all.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "").Equals(button, StringComparison.OrdinalIgnoreCase)).PerformClick()
+                      End Sub)
+    End Sub
+
+    Public Shared Function AllControls(ByVal parent As Control) As List(Of Control)
+        Dim all As New List(Of Control)
+        For Each c As Control In parent.Controls
+            all.Add(c)
+            all.AddRange(AllControls(c))
+        Next
+        Return all
+    End Function
+
+    ''' <summary>Raises a control's event the way Windows Forms does, through its On... method.</summary>
+    Public Shared Sub Raise(ByVal target As Object, ByVal eventName As String, ByVal args As EventArgs)
+        target.GetType().GetMethod("On" & eventName, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public, Nothing, {args.GetType()}, Nothing).Invoke(target, {args})
+    End Sub
+
+    ''' <summary>The node of a tree whose text starts with name, searched through all levels.</summary>
+    Public Shared Function Node(ByVal tree As TreeView, ByVal name As String) As TreeNode
+        Return AllNodes(tree.Nodes).FirstOrDefault(Function(n) n.Text.StartsWith(name))
+    End Function
+
+    Public Shared Function AllNodes(ByVal nodes As TreeNodeCollection) As List(Of TreeNode)
+        Dim all As New List(Of TreeNode)
+        For Each n As TreeNode In nodes
+            all.Add(n)
+            all.AddRange(AllNodes(n.Nodes))
+        Next
+        Return all
+    End Function
+
+    ''' <summary>Selects the tree item and double-clicks it.</summary>
+    Public Sub DoubleClick(ByVal tree As TreeView, ByVal name As String)
+        Post(Sub()
+                 tree.SelectedNode = Node(tree, name)
+                 Raise(tree, "DoubleClick", EventArgs.Empty)
+             End Sub)
+    End Sub
+
+    Public Function DebugLines() As List(Of String)
+        Return Ui(Function() Main.DebugList.Items.Cast(Of Object)().Select(Function(o) o.ToString()).ToList())
+    End Function
+End Class
