@@ -436,7 +436,7 @@ DoneModelDumpChecks:
                         hexvalue = -1
                         If d >= "0" And d <= "9" Then                                   ' so "0"-"9" represents normal dec, 
                             hexvalue = Asc(d) - Asc("0")
-                            tmp = tmp * 10 + hexvalue
+                            tmp = tmp * If(hexflag, 16, 10) + hexvalue
                             fieldsize = True
                         End If
                         If d >= "A" And d <= "Z" And hexflag Then                               ' unless hex entry (triggered by $) is in progress, 
@@ -591,7 +591,7 @@ MessageBuilt:
                     hexvalue = -1
                     If d >= "0" And d <= "9" Then
                         hexvalue = Asc(d) - Asc("0")
-                        tmp = tmp * 10 + hexvalue
+                        tmp = tmp * If(hexflag, 16, 10) + hexvalue
                         fieldsize = True
                     End If
                     If (d >= "A" And d <= "Z") And hexflag Then
@@ -915,8 +915,8 @@ ReadMoreDigits:
                                 If DebugNeedToChangeAValue = True Then
                                     If addr >= 0 And addr < 10099 And anarg(index + 3) < 256 Then
                                         ValuesRecentChangeFlag = True
-                                        AddrValue(addr) = anarg(index + 3)
-                                        AddrUpdated(addr) = True
+                                        AddrValue(addr + index - 1) = anarg(index + 3)
+                                        AddrUpdated(addr + index - 1) = True
                                     End If
                                 End If
                             Next index

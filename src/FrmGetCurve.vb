@@ -35,7 +35,7 @@ Public Class FrmGetCurve
         Me.Button7.BackColor = Color.Black
         Me.Button7.ForeColor = Color.White
         Me.Button8.BackColor = Color.Orange
-        Me.Button7.ForeColor = Color.White
+        Me.Button8.ForeColor = Color.White
 
         ' style axis-lines
         With Me.Chart1.ChartAreas(0)

@@ -782,8 +782,8 @@ Public Class FrmLoad
                 adroldval = 0
                 adrnewval = 0
                 For I = 0 To MenuItems(mi).AddrLen - 1
-                    adroldval = adroldval * 256 + AddrValue(addr)
-                    adrnewval = adrnewval * 256 + AddrNewValue(addr)
+                    adroldval = adroldval * 256 + AddrValue(addr + I)
+                    adrnewval = adrnewval * 256 + AddrNewValue(addr + I)
                 Next
                 ' DisplayCode 1..8 masks the value with BitMask, so items sharing an address
                 ' compare only their own bits.

@@ -245,7 +245,7 @@ Partial Friend Class FrmMain
                 DoSaveTheGETCURVE()
 
             Case "FailTheGETCURVE"
-                FrmMessagePopupText = "GETCURVE FAILED (CODE=" & GETCURVEheight.ToString & ")"
+                FrmMessagePopupText = "GETCURVE FAILED (CODE=" & GETCURVEfailure.ToString & ")"
                 RefetchMenusFlag = 0
 
             Case "ShowCHANGE"

@@ -81,6 +81,8 @@ Partial Class FrmMain
             AdjustmenttxtNew.Select()
             AdjustmentFirstKeypress = True
         Else
+            ' Both values are still in display units here, so an unchanged value sends nothing.
+            Dim changed As Boolean = AdjustmentValueNew <> AdjustmentValueCurrent
             ' new scale trick...
             If MenuItems(AdjustmentChangeIndex).DisplayCode = 50 Then '5x
                 AdjustmentValueNew = AdjustmentValueNew \ 5
@@ -94,9 +96,7 @@ Partial Class FrmMain
                 End If
             End If
             AdjustmentState = ""
-            ' The comparison comes after scaling, so AdjustmentValueCurrent is in stored units. An
-            ' unchanged value sends nothing.
-            If AdjustmentValueNew <> AdjustmentValueCurrent Then
+            If changed Then
                 EZcalComms.NeedToChangeValueAddr = MenuItems(AdjustmentChangeIndex).AddrStart
                 EZcalComms.NeedToChangeValueLength = MenuItems(AdjustmentChangeIndex).AddrLen
                 EZcalComms.NeedToChangeValueValue = AdjustmentValueNew
@@ -158,10 +158,8 @@ Partial Class FrmMain
         ' Val takes the leading number of the list entry text as the new value.
         v = Val(MachinelstMachine.SelectedItem)
         If v <> AdjustmentValueCurrent Then
-            ' Uses ChangeIndex, not AdjustmentChangeIndex, so ChangeIndex must be set before this
-            ' panel is shown.
-            EZcalComms.NeedToChangeValueAddr = MenuItems(ChangeIndex).AddrStart
-            EZcalComms.NeedToChangeValueLength = MenuItems(ChangeIndex).AddrLen
+            EZcalComms.NeedToChangeValueAddr = MenuItems(AdjustmentChangeIndex).AddrStart
+            EZcalComms.NeedToChangeValueLength = MenuItems(AdjustmentChangeIndex).AddrLen
             EZcalComms.NeedToChangeValueValue = v
             EZcalComms.NeedToChangeValueHex = False
             If OFFLINEmode > 0 Then

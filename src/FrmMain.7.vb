@@ -447,11 +447,11 @@ Partial Friend Class FrmMain
                         STARTrow -= 1
                     End While
 
-                    ' No zero cell was found down to the start address. STARTrow = 0 makes the
-                    ' forward walk below begin at cell 1.
+                    ' No zero cell was found down to the start address, so the forward walk below
+                    ' begins at the first cell.
                     If AddrValue(STARTrow) <> 0 Then
                         'we wrapped around
-                        STARTrow = 0
+                        STARTrow = HELPLOGstartaddr - 1
                     End If
 
                     b = 1

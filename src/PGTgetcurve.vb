@@ -30,11 +30,11 @@ Module PGTgetcurve
             If Not (GETCURVEheight > 100) Then
                 If GETCURVEheight < 0 Then
                     GETCURVEstate = 1
-                    request = "" & Chr(255)
+                    request = Chr(2) & Chr(HeightByHeightAddr \ 256) & Chr(HeightByHeightAddr Mod 256) & Chr(1) & Chr(255)
                     GetCurveInitialize()
                     HeightByHeightLength = HeightByHeightLengthFenbedex
                 Else
-                    If GETCURVEstate = 1 Then request = "" & Chr(GETCURVEheight)
+                    If GETCURVEstate = 1 Then request = Chr(2) & Chr(HeightByHeightAddr \ 256) & Chr(HeightByHeightAddr Mod 256) & Chr(1) & Chr(GETCURVEheight)
                     If GETCURVEstate = 2 Then request = Chr(1) & Chr(7) & Chr(108) & Chr(HeightByHeightLength)
                 End If
                 Return request

@@ -1497,7 +1497,7 @@ Module PGTmenus
                     DataString = Chr(1) _
                                         & Chr(LastFetchAddr \ 256) _
                                         & Chr(LastFetchAddr Mod 256) _
-                                        & Chr(CurrentFetchCount)
+                                        & Chr(CurrentFetchCount + 1)
                     If PGTDUMPDEBUGflag Then DEBUGWRITETOFILE("ONGOINGFETCHCURRENTTX " & LastFetchAddr.ToString() & "/" & CurrentFetchCount.ToString(), "")
                     Return DataString
                 End If

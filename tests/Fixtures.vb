@@ -1,0 +1,13 @@
+''' <summary>The program started with one stand-in EZcal Max plugged in, connected, menus fetched.</summary>
+Public Class Connected
+    Implements IDisposable
+    Public ReadOnly Program As New Session()
+
+    Public Sub New()
+        Program.WaitConnected()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Program.Dispose()
+    End Sub
+End Class
