@@ -58,13 +58,16 @@ Module PGTchangevalue
                     EZcalComms.NeedToChangeValueValue = 0
                     EZcalComms.NeedToChangeValueHex = False
                     ' Offline, zero goes straight into the local mirror and the byte is marked
-                    ' updated. Online, only the request flag is raised for the comms code.
+                    ' updated. Online, one request of addrlen zero bytes is raised for the comms code.
                     If MenuData.OFFLINEmode <> 0 Then
                         If EZcalComms.NeedToChangeValueLength = 1 Then
                             MenuData.AddrValue(EZcalComms.NeedToChangeValueAddr) = EZcalComms.NeedToChangeValueValue
                             MenuData.AddrUpdated(EZcalComms.NeedToChangeValueAddr) = True
                         End If
                     Else
+                        EZcalComms.NeedToChangeValueAddr = addr
+                        EZcalComms.NeedToChangeValueLength = addrlen
+                        EZcalComms.NeedToChangeValueBigValue = 0
                         EZcalComms.NeedToChangeAValue = True
                     End If
                 Next

@@ -4,7 +4,12 @@ Public Class Connected
     Public ReadOnly Program As New Session()
 
     Public Sub New()
-        Program.WaitConnected()
+        Try
+            Program.WaitConnected()
+        Catch
+            Program.Dispose()
+            Throw
+        End Try
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

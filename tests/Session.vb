@@ -27,8 +27,13 @@ Public NotInheritable Class Session
         End If
         Environment.SetEnvironmentVariable("EZPGT_HID_DIR", HidFolder)
         Directory.CreateDirectory(HidFolder)
-        If adapters IsNot Nothing Then PlugIn(adapters)
-        Start()
+        Try
+            If adapters IsNot Nothing Then PlugIn(adapters)
+            Start()
+        Catch
+            Dispose()
+            Throw
+        End Try
     End Sub
 
     Private Shared Function FindRoot() As String
@@ -40,7 +45,7 @@ Public NotInheritable Class Session
     End Function
 
     Private Sub PlugIn(ByVal adapters As String)
-        Dim info As New ProcessStartInfo("bash", """" & Path.Combine(Root, "stubs", "ezcal-start") & """ " & adapters) With {.UseShellExecute = False}
+        Dim info As New ProcessStartInfo("setsid", "bash """ & Path.Combine(Root, "stubs", "ezcal-start") & """ " & adapters) With {.UseShellExecute = False}
         info.EnvironmentVariables("EZPGT_HID_DIR") = HidFolder
         Device = Process.Start(info)
         Dim nodes As Integer = If(adapters = "--two", 2, 1)
@@ -71,12 +76,15 @@ Public NotInheritable Class Session
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Close()
-        If Device IsNot Nothing AndAlso Not Device.HasExited Then
-            Process.Start("kill", Device.Id.ToString()).WaitForExit()
-            Device.WaitForExit(10000)
-        End If
-        If Directory.Exists(HidFolder) Then Directory.Delete(HidFolder, True)
+        Try
+            Close()
+        Finally
+            If Device IsNot Nothing AndAlso Not Device.HasExited Then
+                Process.Start("kill", "-TERM -- -" & Device.Id.ToString()).WaitForExit()
+                Device.WaitForExit(10000)
+            End If
+            If Directory.Exists(HidFolder) Then Directory.Delete(HidFolder, True)
+        End Try
     End Sub
 
     ''' <summary>Runs on the UI thread and waits for it.</summary>
@@ -109,14 +117,23 @@ Public NotInheritable Class Session
 
     ''' <summary>Waits for an open window with this title (on any thread) and returns it.</summary>
     Public Function WaitForWindow(ByVal title As String, Optional ByVal seconds As Integer = 30) As Form
+        Return WaitForDialog(Function(f) CStr(f.Invoke(Function() f.Text)) = title, "window " & title, seconds)
+    End Function
+
+    ''' <summary>Waits for a message box (MsgBox or MessageBox) to open and returns it.</summary>
+    Public Function WaitForMessageBox() As Form
+        Return WaitForDialog(Function(f) f.GetType().Name = "MessageBoxForm", "a message box")
+    End Function
+
+    Public Function WaitForDialog(ByVal match As Func(Of Form, Boolean), ByVal what As String, Optional ByVal seconds As Integer = 30) As Form
         Dim found As Form = Nothing
         WaitFor(Function()
                     Try
-                        found = Application.OpenForms.Cast(Of Form)().ToList().FirstOrDefault(Function(f) Not f.IsDisposed AndAlso f.Visible AndAlso CStr(f.Invoke(Function() f.Text)) = title)
+                        found = Application.OpenForms.Cast(Of Form)().ToList().FirstOrDefault(Function(f) Not f.IsDisposed AndAlso f.Visible AndAlso match(f))
                     Catch ex As InvalidOperationException
                     End Try
                     Return found IsNot Nothing
-                End Function, "window " & title, False, seconds)
+                End Function, what, False, seconds)
         Return found
     End Function
 
