@@ -1305,7 +1305,6 @@ Module EZcalComms
         If opcodebytecount = 2 Then 'WRITE reply
             If NeedToChangeAValue Then
                 If addr2 = NeedToChangeValueAddr And length2 = NeedToChangeValueLength Then
-                    NeedToChangeAValue = False
                     ValuesRecentChangeFlag = True
                     FrmDebug.AnAddressWasWritten(NeedToChangeValueAddr, MenuData.AddrValue(NeedToChangeValueAddr), NeedToChangeValueValue)
                     If (length2 = 1) Then
@@ -1332,6 +1331,8 @@ Module EZcalComms
                     If NeedToChangeValueAddr = MenuData.AddrModel Or NeedToChangeValueAddr = MenuData.AddrCustomer Then
                         NewEZCOMMSstate = 200
                     End If
+                    ' Cleared last: a waiting writer may then set the next address.
+                    NeedToChangeAValue = False
                 End If
             End If
         End If

@@ -18,8 +18,9 @@ Public NotInheritable Class Session
     Private Device As Process
     Private UiThread As Thread
 
-    ''' <summary>adapters: Nothing for no adapter, "" for one EZcal Max, or an ezcal-start option.</summary>
-    Public Sub New(Optional ByVal adapters As String = "", Optional ByVal fresh As Boolean = True)
+    ''' <summary>adapters: Nothing for no adapter, "" for one EZcal Max, or an ezcal-start option;
+    ''' changes: lines that replace the lines of controller.txt starting with the same two words.</summary>
+    Public Sub New(Optional ByVal adapters As String = "", Optional ByVal fresh As Boolean = True, Optional ByVal changes As String() = Nothing)
         If fresh Then
             For Each folder As String In {"MENUFILES", "DATA_DEFAULT"}
                 If Directory.Exists(Path.Combine(StartupPath, folder)) Then Directory.Delete(Path.Combine(StartupPath, folder), True)
@@ -28,7 +29,7 @@ Public NotInheritable Class Session
         Environment.SetEnvironmentVariable("EZPGT_HID_DIR", HidFolder)
         Directory.CreateDirectory(HidFolder)
         Try
-            If adapters IsNot Nothing Then PlugIn(adapters)
+            If adapters IsNot Nothing Then PlugIn(adapters, changes)
             Start()
         Catch
             Dispose()
@@ -44,13 +45,18 @@ Public NotInheritable Class Session
         Return folder
     End Function
 
-    Private Sub PlugIn(ByVal adapters As String)
+    Private Sub PlugIn(ByVal adapters As String, ByVal changes As String())
         Dim info As New ProcessStartInfo("setsid", "bash """ & Path.Combine(Root, "stubs", "ezcal-start") & """ " & adapters) With {.UseShellExecute = False}
         info.EnvironmentVariables("EZPGT_HID_DIR") = HidFolder
+        If changes IsNot Nothing Then
+            Dim content As String = HidFolder & ".txt"
+            File.WriteAllLines(content, File.ReadAllLines(Path.Combine(Root, "stubs", "EzcalDevice", "controller.txt")).Select(
+                Function(line) If(changes.FirstOrDefault(Function(c) String.Join(" ", c.Split(" "c).Take(2)) = String.Join(" ", line.Split(" "c).Take(2))), line)))
+            info.EnvironmentVariables("EZPGT_CONTROLLER") = content
+        End If
         Device = Process.Start(info)
         Dim nodes As Integer = If(adapters = "--two", 2, 1)
         WaitFor(Function() Directory.GetFileSystemEntries(HidFolder).Length >= nodes, "the adapter stand-in", False)
-        Thread.Sleep(500)
     End Sub
 
     ''' <summary>Starts the program: My.Application makes FrmMain, loads and shows it.</summary>
@@ -84,6 +90,7 @@ Public NotInheritable Class Session
                 Device.WaitForExit(10000)
             End If
             If Directory.Exists(HidFolder) Then Directory.Delete(HidFolder, True)
+            File.Delete(HidFolder & ".txt")
         End Try
     End Sub
 
@@ -113,6 +120,11 @@ Public NotInheritable Class Session
     ''' <summary>Waits until the comms reach the steady data fetch with the trees filled.</summary>
     Public Sub WaitConnected()
         WaitFor(Function() GenericHid.EZcalComms.EZCOMMSstate >= 210 AndAlso Main.TreeViewMainDiags.Nodes.Count > 0, "the connection and the trees", True, 90)
+    End Sub
+
+    ''' <summary>Waits until the background clone fetch has read every block (SAVE and LOAD wait for it).</summary>
+    Public Sub WaitCloneFetched()
+        WaitFor(Function() GenericHid.PGTclonedata.CloneDataMaxAllFetched AndAlso Not (GenericHid.PGTclonedata.CloneFetchState > 0 And GenericHid.PGTclonedata.CloneFetchState < 100), "the clone fetch", False, 90)
     End Sub
 
     ''' <summary>Waits for an open window with this title (on any thread) and returns it.</summary>
