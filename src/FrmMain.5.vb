@@ -566,7 +566,7 @@ Partial Class FrmMain
 
             'Get File Choice Before Begin
             If PGTgetcurve.GetCurveViewFlag Then
-                FrmFileOpen.DefaultFile = MenuData.LOADfilepath
+                FrmFileOpen.DefaultFile = PGTgetcurve.GETCURVEfilepath
                 FrmFileOpen.FileType = "GETCURVELOAD"
                 SilenceSuspended = True         'stifle these
                 lblHelp.Text = "VIEW GETCURVE FILE ..."

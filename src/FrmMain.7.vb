@@ -201,7 +201,7 @@ Partial Friend Class FrmMain
             Return
         End If
 
-        FrmFileOpen.DefaultFile = LOADfilepath
+        FrmFileOpen.DefaultFile = GETCURVEfilepath
 
         FrmFileOpen.FileType = "GETCURVESAVE"
         SilenceSuspended = 1
