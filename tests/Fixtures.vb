@@ -7,7 +7,9 @@ Public Class Connected
         Me.New(Nothing)
     End Sub
 
-    Protected Sub New(ByVal changes As String())
+    ''' <summary>changes: see Session; debugExtra: the Startup DebugExtra setting to start with.</summary>
+    Protected Sub New(ByVal changes As String(), Optional ByVal debugExtra As String = Nothing)
+        If debugExtra IsNot Nothing Then SaveSetting("EZPGT2024", "Startup", "DebugExtra", debugExtra)
         Program = New Session(changes:=changes)
         Try
             Program.WaitConnected()
@@ -28,5 +30,14 @@ Public Class ConnectedWithFullHelpLog
 
     Public Sub New()
         MyBase.New({"MEM 2500 5 12 5 12 5 12 5 12"})
+    End Sub
+End Class
+
+''' <summary>As Connected, with the TRICKS window's frame entry shown (DebugExtra MELNEVIODEBUG).</summary>
+Public Class ConnectedWithFrameEntry
+    Inherits Connected
+
+    Public Sub New()
+        MyBase.New(Nothing, "MELNEVIODEBUG")
     End Sub
 End Class

@@ -1,0 +1,44 @@
+Imports GenericHid
+
+''' <summary>TRICKS (FrmDebug): WRITE and READ of addresses and raw TX/RX frames, with hex fields
+''' and the decode of their replies.</summary>
+Public Class DebugWindowTests
+    Implements IClassFixture(Of ConnectedWithFrameEntry)
+    Private ReadOnly program As Session
+    Private ReadOnly window As FrmDebug
+
+    Public Sub New(ByVal fixture As ConnectedWithFrameEntry)
+        program = fixture.Program
+        program.Ui(Sub() program.Main.cmdProgramDebug.PerformClick())
+        window = CType(program.WaitForDialog(Function(f) TypeOf f Is FrmDebug, "the TRICKS window"), FrmDebug)
+    End Sub
+
+    ''' <summary>Types a command number (a key in CMD enables TX/RX) and data, clicks a button, and returns TX and the decoded reply.</summary>
+    Private Function Send(ByVal button As Button, ByVal data As String, Optional ByVal command As String = Nothing) As String()
+        program.Ui(Sub()
+                       If command IsNot Nothing Then
+                           Session.Raise(window.txtCOMMAND, "KeyPress", New KeyPressEventArgs(command(0)))
+                           window.txtCOMMAND.Text = command
+                       End If
+                       window.txtDATA.Text = data
+                       button.PerformClick()
+                   End Sub)
+        program.WaitFor(Function() window.txtRX.Text.StartsWith("("), "the reply to " & data)
+        Return program.Ui(Function() {window.txtTX.Text, window.txtDecode.Text})
+    End Function
+
+    <Fact>
+    Public Sub HexWriteStoresEachByteAndReadsBack()
+        Dim written As String() = Send(window.cmdWrite, "$3E8/2=$1234")
+        Assert.StartsWith("(8)02-03-E8-02-12-34-", written(0))
+        Assert.Equal("W1000/2=18/52=4660", written(1))
+        Assert.Equal({18S, 52S}, {MenuData.AddrValue(1000), MenuData.AddrValue(1001)})
+        Assert.StartsWith("(6)01-03-E8-02-", Send(window.cmdRead, "1000/2")(0))
+    End Sub
+
+    <Fact>
+    Public Sub RawFrameTakesHexFields()
+        Dim sent As String() = Send(window.cmdTXRX, "$3/$E8/$10", "1")
+        Assert.StartsWith("(6)01-03-E8-10-", sent(0))
+    End Sub
+End Class
