@@ -59,8 +59,20 @@ Public NotInheritable Class Session
         WaitFor(Function() Directory.GetFileSystemEntries(HidFolder).Length >= nodes, "the adapter stand-in", False)
     End Sub
 
-    ''' <summary>Starts the program: My.Application makes FrmMain, loads and shows it.</summary>
+    Private Shared Started As Boolean
+
+    ''' <summary>Starts the program: My.Application makes FrmMain, loads and shows it. A later start
+    ''' in the same test process first puts the program's modules back as a new process has them.</summary>
     Public Sub Start()
+        If Started Then
+            For Each m As Type In GetType(GenericHid.FrmMain).Assembly.GetTypes().Where(Function(t) t.IsDefined(GetType(CompilerServices.StandardModuleAttribute), False))
+                For Each f As FieldInfo In m.GetFields(BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic).Where(Function(x) Not x.IsLiteral AndAlso Not x.IsInitOnly)
+                    f.SetValue(Nothing, If(f.FieldType.IsValueType, Activator.CreateInstance(f.FieldType), Nothing))
+                Next
+                If m.TypeInitializer IsNot Nothing Then m.TypeInitializer.Invoke(Nothing, Nothing)
+            Next
+        End If
+        Started = True
         UiThread = New Thread(Sub() GenericHid.My.MyProject.Application.Run(New String() {}))
         UiThread.SetApartmentState(ApartmentState.STA)
         UiThread.IsBackground = True
@@ -112,10 +124,22 @@ Public NotInheritable Class Session
         Dim deadline As Date = Date.Now.AddSeconds(seconds)
         Do
             If If(onUi, Ui(condition), condition()) Then Return
-            If Date.Now > deadline Then Throw New TimeoutException("waited " & seconds.ToString() & " s for " & what)
+            If Date.Now > deadline Then Throw New TimeoutException("waited " & seconds.ToString() & " s for " & what & OpenMessageBoxes())
             Thread.Sleep(100)
         Loop
     End Sub
+
+    ''' <summary>The texts of the open message boxes, to tell why a wait ran out.</summary>
+    Private Shared Function OpenMessageBoxes() As String
+        Dim texts As String = ""
+        Try
+            For Each box As Form In Application.OpenForms.Cast(Of Form)().ToList().Where(Function(f) f.GetType().Name = "MessageBoxForm")
+                texts &= " [message box: " & String.Join(" ", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) CStr(f.GetValue(box)))) & "]"
+            Next
+        Catch ex As InvalidOperationException
+        End Try
+        Return texts
+    End Function
 
     ''' <summary>Waits until the comms reach the steady data fetch with the trees filled.</summary>
     Public Sub WaitConnected()

@@ -1,0 +1,29 @@
+Imports System.IO
+
+''' <summary>Program end and the next start: the EXPAND file and the menu file's messages are kept,
+''' and the next start reads the menu file instead of fetching and restores the shown tree with its branches as they were left.</summary>
+Public Class RestartTests
+    <Fact>
+    Public Sub NextStartReadsTheMenuFileAndRestoresTheTrees()
+        Using first As New Session()
+            first.WaitConnected()
+            first.Ui(Sub()
+                         first.Main.cmdSetups.PerformClick()
+                         For Each tree As TreeView In {first.Main.TreeViewMainDiags, first.Main.TreeViewMainAdj, first.Main.TreeViewMainSetups, first.Main.TreeViewMainCals, first.Main.TreeViewMainDebug}
+                             tree.CollapseAll()
+                         Next
+                     End Sub)
+            first.Close()
+        End Using
+        Assert.Contains("DEFAULT=SETUPS", File.ReadAllLines(Path.Combine(Session.StartupPath, "DATA_DEFAULT", "M123V010.EXPAND")))
+        Assert.Contains("[MESSAGES]", File.ReadAllLines(Path.Combine(Session.StartupPath, "MENUFILES", "M123V010.EZPGT")))
+
+        Using second As New Session(fresh:=False)
+            second.WaitConnected()
+            Dim lines As List(Of String) = second.DebugLines()
+            Assert.DoesNotContain(lines, Function(l) l.StartsWith("FETCHING MENUS"))
+            Assert.Contains(lines, Function(l) l.StartsWith("READING MENUFILE"))
+            second.WaitFor(Function() second.Main.TreeViewMainSetups.Visible AndAlso Not Session.Node(second.Main.TreeViewMainSetups, "OPTIONS").IsExpanded, "the restored tree")
+        End Using
+    End Sub
+End Class
