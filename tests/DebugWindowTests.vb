@@ -13,17 +13,22 @@ Public Class DebugWindowTests
         window = CType(program.WaitForDialog(Function(f) TypeOf f Is FrmDebug, "the TRICKS window"), FrmDebug)
     End Sub
 
-    ''' <summary>Types a command number (a key in CMD enables TX/RX) and data, clicks a button, and returns TX and the decoded reply.</summary>
+    ''' <summary>Types a command number (a key in CMD enables TX/RX) and data, clicks a button, and
+    ''' returns TX and the decoded reply. The window waits 50 heartbeat ticks for a reply, which Mono
+    ''' makes 1 ms each, so on NO REPLY it clicks again, as a user does.</summary>
     Private Function Send(ByVal button As Button, ByVal data As String, Optional ByVal command As String = Nothing) As String()
-        program.Ui(Sub()
-                       If command IsNot Nothing Then
-                           Session.Raise(window.txtCOMMAND, "KeyPress", New KeyPressEventArgs(command(0)))
-                           window.txtCOMMAND.Text = command
-                       End If
-                       window.txtDATA.Text = data
-                       button.PerformClick()
-                   End Sub)
-        program.WaitFor(Function() window.txtRX.Text.StartsWith("("), "the reply to " & data)
+        For attempt As Integer = 1 To 5
+            program.Ui(Sub()
+                           If command IsNot Nothing Then
+                               Session.Raise(window.txtCOMMAND, "KeyPress", New KeyPressEventArgs(command(0)))
+                               window.txtCOMMAND.Text = command
+                           End If
+                           window.txtDATA.Text = data
+                           button.PerformClick()
+                       End Sub)
+            program.WaitFor(Function() window.txtRX.Text.StartsWith("(") Or window.txtRX.Text = "NO REPLY", "the reply to " & data)
+            If program.Ui(Function() window.txtRX.Text.StartsWith("(")) Then Exit For
+        Next
         Return program.Ui(Function() {window.txtTX.Text, window.txtDecode.Text})
     End Function
 
