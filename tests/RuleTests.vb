@@ -1,7 +1,7 @@
 Imports System.IO
 Imports GenericHid
 
-''' <summary>Rules the device jobs rest on: the reply CRC check and the menu file's header checks.</summary>
+''' <summary>Rules the device jobs rest on: the reply CRC check, the display codes and the menu file's header checks.</summary>
 Public Class RuleTests
     <Fact>
     Public Sub CrcCheckTellsWhichByteIsWrong()
@@ -11,6 +11,14 @@ Public Class RuleTests
         Assert.Equal(1, EZcalComms.CheckCrc("AB"))
         Assert.Equal(2, EZcalComms.CheckCrc(message.Substring(0, 4) & Chr(Asc(message(4)) Xor 1) & message(5)))
         Assert.Equal(3, EZcalComms.CheckCrc(message.Substring(0, 5) & Chr(Asc(message(5)) Xor 1)))
+    End Sub
+
+    <Fact>
+    Public Sub DisplayCodesFormatTheValue()
+        MenuData.AddrValue(400) = 1
+        MenuData.AddrValue(450) = 0
+        Dim text As Func(Of Integer, Integer, Integer, String) = Function(display, address, value) PGTmenus.GetTextOfValue(New ShortMenuItem With {.DisplayCode = display, .AddrStart = address, .UnitsCode = ""}, value, Nothing, 1)
+        Assert.Equal({"33", "2/1", "5.0", "50", "25"}, {text(9, 0, 33), text(13, 0, 33), text(14, 0, 50), text(14, 50, 50), text(50, 50, 5)})
     End Sub
 
     <Fact>
