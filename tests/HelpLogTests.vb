@@ -38,7 +38,7 @@ Public Class FullHelpLogTests
     Public Sub SaveListsAFullRingFromItsFirstCell()
         Dim main As FrmMain = program.Main
         program.WaitCloneFetched()
-        program.WaitFor(Function() {33029, 33036}.All(Function(i) Not PGTmenus.GetAMessage(i).StartsWith("MSG#")), "the logged help messages")
+        program.WaitHelpMessages()
         program.Ui(Sub() Session.Raise(main, "KeyDown", New KeyEventArgs(Keys.S Or Keys.Control)))
         program.WaitFor(Function() main.txtPopupMessage.Text.StartsWith("QSAVE SUCCESSFUL"), "the quick save", True, 90)
         Dim name As String = program.Ui(Function() main.txtPopupMessage.Text).Split({vbCrLf}, StringSplitOptions.None)(1)

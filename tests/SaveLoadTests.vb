@@ -24,7 +24,7 @@ Public Class SaveLoadTests
 
     <Fact>
     Public Sub SaveWritesTheValuesAndLoggedHelpToTheChosenFile()
-        program.WaitFor(Function() {33029, 33036}.All(Function(i) Not PGTmenus.GetAMessage(i).StartsWith("MSG#")), "the logged help messages")
+        program.WaitHelpMessages()
         program.Ui(Sub() main.cmdButtonSave.PerformClick())
         Session.Answer(program.WaitForWindow("CREATE SAVELOAD FILE", 90), "QSAVEM123V010")
         Dim saved As String() = SavedFile("SAVE SUCCESSFUL")

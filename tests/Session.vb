@@ -151,6 +151,11 @@ Public NotInheritable Class Session
         WaitFor(Function() GenericHid.PGTclonedata.CloneDataMaxAllFetched AndAlso Not (GenericHid.PGTclonedata.CloneFetchState > 0 And GenericHid.PGTclonedata.CloneFetchState < 100), "the clone fetch", False, 90)
     End Sub
 
+    ''' <summary>Waits until the texts of the stand-in's logged help (messages 33029 and 33036) are fetched.</summary>
+    Public Sub WaitHelpMessages()
+        WaitFor(Function() {33029, 33036}.All(Function(i) Not GenericHid.PGTmenus.GetAMessage(i).StartsWith("MSG#")), "the logged help messages")
+    End Sub
+
     ''' <summary>Waits for an open window with this title (on any thread) and returns it.</summary>
     Public Function WaitForWindow(ByVal title As String, Optional ByVal seconds As Integer = 30) As Form
         Return WaitForDialog(Function(f) CStr(f.Invoke(Function() f.Text)) = title, "window " & title, seconds)
