@@ -3,7 +3,7 @@ Imports GenericHid
 ''' <summary>TRICKS (FrmDebug): WRITE and READ of addresses and raw TX/RX frames, with hex fields
 ''' and the decode of their replies.</summary>
 Public Class DebugWindowTests
-    Implements IClassFixture(Of ConnectedWithFrameEntry)
+    Implements IClassFixture(Of ConnectedWithFrameEntry), IDisposable
     Private ReadOnly program As Session
     Private ReadOnly window As FrmDebug
 
@@ -11,6 +11,11 @@ Public Class DebugWindowTests
         program = fixture.Program
         program.Ui(Sub() program.Main.cmdProgramDebug.PerformClick())
         window = CType(program.WaitForDialog(Function(f) TypeOf f Is FrmDebug, "the TRICKS window"), FrmDebug)
+    End Sub
+
+    ''' <summary>Closes the window again (it only hides), so that it is not open when the program ends.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        program.Ui(Sub() window.Close())
     End Sub
 
     ''' <summary>Types a command number (a key in CMD enables TX/RX) and data, clicks a button, and
