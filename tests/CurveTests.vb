@@ -65,7 +65,7 @@ Public Class CurveTests
         Assert.Matches("CURVETEST(\.\d{4})?\.CRV$", saved)
         CloseChart(window)
 
-        program.Ui(Sub() Session.Raise(main.cmdGetCurve, "DragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, {saved}), 0, 0, 0, DragDropEffects.Move, DragDropEffects.Move)))
+        program.DropFile(main.cmdGetCurve, saved)
         Dim viewed As FrmGetCurve = Chart()
         program.WaitFor(Function() Drawn(viewed), "the curve from the file", False)
         Assert.Equal(fetched, Points(viewed, 0))
@@ -84,7 +84,7 @@ Public Class CurveTests
             Dim file As String = Path.Combine(DataFolder, "BAD" & bad.Value & ".CRV")
             Directory.CreateDirectory(DataFolder)
             IO.File.WriteAllText(file, "PGT=M123" & vbCrLf & "PGT=V010" & vbCrLf & bad.Key & vbCrLf)
-            program.Ui(Sub() Session.Raise(main.cmdGetCurve, "DragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, {file}), 0, 0, 0, DragDropEffects.Move, DragDropEffects.Move)))
+            program.DropFile(main.cmdGetCurve, file)
             program.WaitFor(Function() program.DebugLines().Contains("GETCURVE FAILCODE=" & bad.Value & " WITH FILE " & file), "fail code " & bad.Value)
         Next
         Assert.False(program.Ui(Function() main.BackgroundWorkerPopup.IsBusy))

@@ -62,7 +62,7 @@ Public Class QuickViewTests
     Public Sub DroppedQuickLogFileFillsTheView()
         Dim dropped As String = Path.Combine(Path.GetTempPath(), "ezpgt-quickview-" & Guid.NewGuid().ToString("N") & ".TXT")
         File.WriteAllLines(dropped, {"M999V001=2", "M123V010=3,5"})
-        program.Ui(Sub() Session.Raise(main.cmdButtonQuickView2, "DragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, {dropped}), 0, 0, 0, DragDropEffects.Move, DragDropEffects.Move)))
+        program.DropFile(main.cmdButtonQuickView2, dropped)
         Assert.Equal({"SOFTWARE", "LIFT"}, Items(main.UserTreeView2))
         Assert.Equal("M123V010=3,5", QuickLogLine("QUICKLOG2.TXT"))
         File.Delete(dropped)

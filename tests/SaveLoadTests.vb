@@ -82,7 +82,7 @@ Public Class SaveLoadTests
         For Each bad As KeyValuePair(Of String(), String) In cases
             Dim file As String = WriteSaveFile(bad.Key)
             program.WaitFor(Function() Not main.BackgroundWorkerPopup.IsBusy, "the previous load to close")
-            program.Ui(Sub() Session.Raise(main.cmdButtonLoad, "DragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, {file}), 0, 0, 0, DragDropEffects.Move, DragDropEffects.Move)))
+            program.DropFile(main.cmdButtonLoad, file)
             program.WaitFor(Function() main.txtPopupMessage.Text = bad.Value, bad.Value)
         Next
         Assert.NotEqual(41S, MenuData.AddrValue(0))

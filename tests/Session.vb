@@ -202,6 +202,11 @@ Public NotInheritable Class Session
         target.GetType().GetMethod("On" & eventName, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public, Nothing, {args.GetType()}, Nothing).Invoke(target, {args})
     End Sub
 
+    ''' <summary>Drops a file on a control, as a drag from the file manager does.</summary>
+    Public Sub DropFile(ByVal target As Control, ByVal file As String)
+        Ui(Sub() Raise(target, "DragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, {file}), 0, 0, 0, DragDropEffects.Move, DragDropEffects.Move)))
+    End Sub
+
     ''' <summary>The node of a tree whose text starts with name, searched through all levels.</summary>
     Public Shared Function Node(ByVal tree As TreeView, ByVal name As String) As TreeNode
         Return AllNodes(tree.Nodes).FirstOrDefault(Function(n) n.Text.StartsWith(name))
