@@ -41,5 +41,6 @@ Public Class RuleTests
             IO.File.Delete(file)
             Assert.Equal(108, program.Ui(Function() PGTmenus.FetchLastMenuFromFile(file)))
         End Using
+        IO.File.Delete(file)
     End Sub
 End Class

@@ -62,18 +62,22 @@ Public NotInheritable Class Session
     Private Shared Started As Boolean
 
     ''' <summary>Starts the program: My.Application makes FrmMain, loads and shows it. A later start
-    ''' in the same test process first puts the program's modules back as a new process has them.</summary>
+    ''' in the same test process first puts the program's modules back as a new process has them,
+    ''' on the UI thread, whose default form instances a module such as ModuleButtons holds.</summary>
     Public Sub Start()
-        If Started Then
-            For Each m As Type In GetType(GenericHid.FrmMain).Assembly.GetTypes().Where(Function(t) t.IsDefined(GetType(CompilerServices.StandardModuleAttribute), False))
-                For Each f As FieldInfo In m.GetFields(BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic).Where(Function(x) Not x.IsLiteral AndAlso Not x.IsInitOnly)
-                    f.SetValue(Nothing, If(f.FieldType.IsValueType, Activator.CreateInstance(f.FieldType), Nothing))
-                Next
-                If m.TypeInitializer IsNot Nothing Then m.TypeInitializer.Invoke(Nothing, Nothing)
-            Next
-        End If
+        Dim again As Boolean = Started
         Started = True
-        UiThread = New Thread(Sub() GenericHid.My.MyProject.Application.Run(New String() {}))
+        UiThread = New Thread(Sub()
+                                  If again Then
+                                      For Each m As Type In GetType(GenericHid.FrmMain).Assembly.GetTypes().Where(Function(t) t.IsDefined(GetType(CompilerServices.StandardModuleAttribute), False))
+                                          For Each f As FieldInfo In m.GetFields(BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic).Where(Function(x) Not x.IsLiteral AndAlso Not x.IsInitOnly)
+                                              f.SetValue(Nothing, If(f.FieldType.IsValueType, Activator.CreateInstance(f.FieldType), Nothing))
+                                          Next
+                                          If m.TypeInitializer IsNot Nothing Then m.TypeInitializer.Invoke(Nothing, Nothing)
+                                      Next
+                                  End If
+                                  GenericHid.My.MyProject.Application.Run(New String() {})
+                              End Sub)
         UiThread.SetApartmentState(ApartmentState.STA)
         UiThread.IsBackground = True
         UiThread.Start()
