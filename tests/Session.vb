@@ -37,6 +37,13 @@ Public NotInheritable Class Session
         End Try
     End Sub
 
+    ''' <summary>Without a handler, Mono's Windows Forms shows its exception dialog, and ends the test
+    ''' process when that raises again (a drop-down's window made for the closed main window as the
+    ''' program ends does); such exceptions are written out instead.</summary>
+    Shared Sub New()
+        AddHandler Application.ThreadException, Sub(sender, e) Console.WriteLine(e.Exception)
+    End Sub
+
     Private Shared Function FindRoot() As String
         Dim folder As String = Path.GetDirectoryName(GetType(Session).Assembly.Location)
         While Not File.Exists(Path.Combine(folder, "stubs", "ezcal-start"))
