@@ -7,7 +7,6 @@ Public Class CurveTests
     Implements IClassFixture(Of Connected)
     Private ReadOnly program As Session
     Private ReadOnly main As FrmMain
-    Private Shared ReadOnly DataFolder As String = Path.Combine(Session.StartupPath, "DATA_DEFAULT")
 
     Public Sub New(ByVal fixture As Connected)
         program = fixture.Program
@@ -81,8 +80,8 @@ Public Class CurveTests
             {good & vbCrLf & "LOADED UP SAMPLES" & vbCrLf & "25 1000", "2004"},
             {"0%,100,200,300,400,500", "2005"}}
         For Each bad As KeyValuePair(Of String, String) In cases
-            Dim file As String = Path.Combine(DataFolder, "BAD" & bad.Value & ".CRV")
-            Directory.CreateDirectory(DataFolder)
+            Dim file As String = Path.Combine(Session.DataFolder, "BAD" & bad.Value & ".CRV")
+            Directory.CreateDirectory(Session.DataFolder)
             IO.File.WriteAllText(file, "PGT=M123" & vbCrLf & "PGT=V010" & vbCrLf & bad.Key & vbCrLf)
             program.DropFile(main.cmdGetCurve, file)
             program.WaitFor(Function() program.DebugLines().Contains("GETCURVE FAILCODE=" & bad.Value & " WITH FILE " & file), "fail code " & bad.Value)

@@ -40,9 +40,7 @@ Public Class FullHelpLogTests
         program.WaitCloneFetched()
         program.WaitHelpMessages()
         program.Ui(Sub() Session.Raise(main, "KeyDown", New KeyEventArgs(Keys.S Or Keys.Control)))
-        program.WaitFor(Function() main.txtPopupMessage.Text.StartsWith("QSAVE SUCCESSFUL"), "the quick save", True, 90)
-        Dim name As String = program.Ui(Function() main.txtPopupMessage.Text).Split({vbCrLf}, StringSplitOptions.None)(1)
-        Dim saved As String() = IO.File.ReadAllLines(IO.Path.Combine(Session.StartupPath, "DATA_DEFAULT", name))
+        Dim saved As String() = program.SavedFile("QSAVE SUCCESSFUL")
         Dim help As Integer = Array.IndexOf(saved, "[HELP]")
         Assert.Equal({"1:LOW BATTERY", "2:OVERLOAD (2/1)", "3:LOW BATTERY", "4:OVERLOAD (2/1)", "5:LOW BATTERY", "6:OVERLOAD (2/1)", "7:LOW BATTERY", "8:OVERLOAD (2/1)", ""},
                      saved.Skip(help + 2).Take(9))

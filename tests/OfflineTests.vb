@@ -28,8 +28,7 @@ Public Class OfflineTests
             program.WaitFor(Function() Session.Node(main.TreeViewMainAdj, "MAX SPEED").Text.EndsWith(" 6.5"), "the new value in the tree")
             program.Ui(Sub() main.cmdButtonSave.PerformClick())
             Session.Answer(program.WaitForWindow("CREATE SAVELOAD FILE", 90), "QSAVEM123V010")
-            program.WaitFor(Function() main.txtPopupMessage.Text.StartsWith("SAVE SUCCESSFUL") AndAlso main.PanelPopupMessage.Visible, "SAVE SUCCESSFUL")
-            Dim saved As String() = File.ReadAllLines(Path.Combine(Session.StartupPath, "DATA_DEFAULT", program.Ui(Function() main.txtPopupMessage.Text).Split({vbCrLf}, StringSplitOptions.None)(1)))
+            Dim saved As String() = program.SavedFile("SAVE SUCCESSFUL")
             Assert.Contains("""MAX SPEED"",""6.5"",""65"",10", saved)
             Assert.Contains("<<<<OFFLINE>>>>", saved)
         End Using

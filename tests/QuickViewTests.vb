@@ -6,7 +6,6 @@ Public Class QuickViewTests
     Implements IClassFixture(Of Connected)
     Private ReadOnly program As Session
     Private ReadOnly main As FrmMain
-    Private Shared ReadOnly DataFolder As String = Path.Combine(Session.StartupPath, "DATA_DEFAULT")
 
     Public Sub New(ByVal fixture As Connected)
         program = fixture.Program
@@ -27,7 +26,7 @@ Public Class QuickViewTests
     End Function
 
     Private Function QuickLogLine(ByVal file As String) As String
-        Return IO.File.ReadAllLines(Path.Combine(DataFolder, file)).First(Function(l) l.StartsWith("M123V010="))
+        Return IO.File.ReadAllLines(Path.Combine(Session.DataFolder, file)).First(Function(l) l.StartsWith("M123V010="))
     End Function
 
     <Fact>
@@ -76,7 +75,7 @@ Public Class QuickViewTests
         Session.Answer(program.WaitForDialog(Function(f) TypeOf f Is FrmQuickLog, "the quick log speeds"), "FAST")
         Session.Answer(program.WaitForWindow("CREATE QUICKLOG FILE"), "QLOG_M123V010")
         program.WaitFor(Function() main.txtPopupMessage.Text.StartsWith("QUICKLOG RUNNING - OK TO STOP ...") AndAlso main.PanelPopupMessage.Visible, "the running log")
-        Dim csv As String = Directory.GetFiles(DataFolder, "QLOG_M123V010*.EZPGT.CSV").Single()
+        Dim csv As String = Directory.GetFiles(Session.DataFolder, "QLOG_M123V010*.EZPGT.CSV").Single()
         program.WaitFor(Function() ReadShared(csv).Length >= 5, "some rows", False)
         program.Ui(Sub() main.cmdPopupMessageOK.PerformClick())
         program.WaitFor(Function() PGTquickview.QuickLogFetchState = 0, "the log to stop")

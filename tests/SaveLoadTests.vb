@@ -6,7 +6,6 @@ Public Class SaveLoadTests
     Implements IClassFixture(Of Connected)
     Private ReadOnly program As Session
     Private ReadOnly main As FrmMain
-    Private Shared ReadOnly DataFolder As String = Path.Combine(Session.StartupPath, "DATA_DEFAULT")
 
     Public Sub New(ByVal fixture As Connected)
         program = fixture.Program
@@ -14,20 +13,12 @@ Public Class SaveLoadTests
         program.WaitCloneFetched()
     End Sub
 
-    ''' <summary>Waits for the popup that starts with heading and returns the saved file it names.</summary>
-    Private Function SavedFile(ByVal heading As String) As String()
-        program.WaitFor(Function() main.txtPopupMessage.Text.StartsWith(heading) AndAlso main.PanelPopupMessage.Visible, heading, True, 90)
-        Dim popup As String() = program.Ui(Function() main.txtPopupMessage.Text).Split({vbCrLf}, StringSplitOptions.None)
-        program.Ui(Sub() main.cmdPopupMessageOK.PerformClick())
-        Return File.ReadAllLines(Path.Combine(DataFolder, popup(1)))
-    End Function
-
     <Fact>
     Public Sub SaveWritesTheValuesAndLoggedHelpToTheChosenFile()
         program.WaitHelpMessages()
         program.Ui(Sub() main.cmdButtonSave.PerformClick())
         Session.Answer(program.WaitForWindow("CREATE SAVELOAD FILE", 90), "QSAVEM123V010")
-        Dim saved As String() = SavedFile("SAVE SUCCESSFUL")
+        Dim saved As String() = program.SavedFile("SAVE SUCCESSFUL")
         Assert.Equal({"PGT=M123", "PGT=V010"}, saved.Take(2))
         Assert.Contains("SNAPSHOT=EZPGT", saved)
         Assert.Contains("""MAX SPEED"",""5.0"",""50"",10", saved)
@@ -41,7 +32,7 @@ Public Class SaveLoadTests
     <Fact>
     Public Sub CtrlSQuickSavesWithoutADialog()
         program.Ui(Sub() Session.Raise(main, "KeyDown", New KeyEventArgs(Keys.S Or Keys.Control)))
-        Dim saved As String() = SavedFile("QSAVE SUCCESSFUL")
+        Dim saved As String() = program.SavedFile("QSAVE SUCCESSFUL")
         Assert.Contains("SNAPSHOT=EZPGT(QSAVE)", saved)
         Assert.Contains("[EZcalProEND]", saved)
     End Sub
@@ -49,8 +40,8 @@ Public Class SaveLoadTests
     ''' <summary>Writes a save file in the data folder and returns its name as the program writes it.</summary>
     Private Function WriteSaveFile(ByVal ParamArray lines As String()) As String
         Dim name As String = "LOAD" & Guid.NewGuid().ToString("N").Substring(0, 8).ToUpper() & ".EZPGT.TXT"
-        Directory.CreateDirectory(DataFolder)
-        IO.File.WriteAllLines(Path.Combine(DataFolder, name), lines)
+        Directory.CreateDirectory(Session.DataFolder)
+        IO.File.WriteAllLines(Path.Combine(Session.DataFolder, name), lines)
         Return Session.StartupPath & "\DATA_DEFAULT\" & name
     End Function
 

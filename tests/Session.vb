@@ -13,6 +13,7 @@ Public NotInheritable Class Session
 
     Public Shared ReadOnly Root As String = FindRoot()
     Public Shared ReadOnly StartupPath As String = Path.GetDirectoryName(GetType(GenericHid.FrmMain).Assembly.Location)
+    Public Shared ReadOnly DataFolder As String = Path.Combine(StartupPath, "DATA_DEFAULT")
     Public ReadOnly HidFolder As String = Path.Combine(Path.GetTempPath(), "ezpgt-test-" & Guid.NewGuid().ToString("N"))
     Friend Main As GenericHid.FrmMain
     Private Device As Process
@@ -239,6 +240,14 @@ Public NotInheritable Class Session
                  Raise(tree, "DoubleClick", EventArgs.Empty)
              End Sub)
     End Sub
+
+    ''' <summary>Waits for the popup that starts with heading, closes it and returns the saved file it names.</summary>
+    Public Function SavedFile(ByVal heading As String) As String()
+        WaitFor(Function() Main.txtPopupMessage.Text.StartsWith(heading) AndAlso Main.PanelPopupMessage.Visible, heading, True, 90)
+        Dim popup As String() = Ui(Function() Main.txtPopupMessage.Text).Split({vbCrLf}, StringSplitOptions.None)
+        Ui(Sub() Main.cmdPopupMessageOK.PerformClick())
+        Return File.ReadAllLines(Path.Combine(DataFolder, popup(1)))
+    End Function
 
     Public Function DebugLines() As List(Of String)
         Return Ui(Function() Main.DebugList.Items.Cast(Of Object)().Select(Function(o) o.ToString()).ToList())
