@@ -1,4 +1,4 @@
-''' <summary>With two adapters plugged in, the program takes the one that the ComPorts setting names, or asks which one to use, and connects to it.</summary>
+''' <summary>With two adapters plugged in, the program asks which one to use, and connects to it.</summary>
 Public Class AdapterChoiceTests
     <Fact>
     Public Sub ChosenAdapterOfTwoIsConnected()
@@ -8,7 +8,10 @@ Public Class AdapterChoiceTests
             Assert.Contains("CONNECTED TO EZCAL MAX #2", program.DebugLines())
         End Using
     End Sub
+End Class
 
+''' <summary>With two adapters plugged in, the program takes the one that the ComPorts setting names without asking.</summary>
+Public Class AdapterSettingTests
     <Fact>
     Public Sub ComPortsSettingPicksTheAdapterWithoutAsking()
         SaveSetting("EZPGT2024", "Startup", "ComPorts", "EZCAL2")

@@ -67,25 +67,11 @@ Public NotInheritable Class Session
         WaitFor(Function() Directory.GetFileSystemEntries(HidFolder).Length >= nodes, "the adapter stand-in", False)
     End Sub
 
-    Private Shared Started As Boolean
-
-    ''' <summary>Starts the program: My.Application makes FrmMain, loads and shows it. A later start
-    ''' in the same test process first puts the program's modules back as a new process has them,
-    ''' on the UI thread, whose default form instances a module such as ModuleButtons holds.</summary>
+    ''' <summary>Starts the program: My.Application makes FrmMain, loads and shows it. A test process
+    ''' starts it once: under Mono the message loop runs on after the main window closes inside a
+    ''' nested DoEvents (which takes the quit message), and a second UI thread beside it misses wake-ups.</summary>
     Public Sub Start()
-        Dim again As Boolean = Started
-        Started = True
-        UiThread = New Thread(Sub()
-                                  If again Then
-                                      For Each m As Type In GetType(GenericHid.FrmMain).Assembly.GetTypes().Where(Function(t) t.IsDefined(GetType(CompilerServices.StandardModuleAttribute), False))
-                                          For Each f As FieldInfo In m.GetFields(BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic).Where(Function(x) Not x.IsLiteral AndAlso Not x.IsInitOnly)
-                                              f.SetValue(Nothing, If(f.FieldType.IsValueType, Activator.CreateInstance(f.FieldType), Nothing))
-                                          Next
-                                          If m.TypeInitializer IsNot Nothing Then m.TypeInitializer.Invoke(Nothing, Nothing)
-                                      Next
-                                  End If
-                                  GenericHid.My.MyProject.Application.Run(New String() {})
-                              End Sub)
+        UiThread = New Thread(Sub() GenericHid.My.MyProject.Application.Run(New String() {}))
         UiThread.SetApartmentState(ApartmentState.STA)
         UiThread.IsBackground = True
         UiThread.Start()
@@ -101,7 +87,6 @@ Public NotInheritable Class Session
         Dim closing As GenericHid.FrmMain = Main
         Post(Sub() closing.Close())
         WaitFor(Function() closing.IsDisposed, "the program to close", False)
-        UiThread.Join(2000)
         Main = Nothing
     End Sub
 
