@@ -17,7 +17,6 @@ Public NotInheritable Class Session
     Public ReadOnly HidFolder As String = Path.Combine(Path.GetTempPath(), "ezpgt-test-" & Guid.NewGuid().ToString("N"))
     Friend Main As GenericHid.FrmMain
     Private Device As Process
-    Private UiThread As Thread
 
     ''' <summary>adapters: Nothing for no adapter, "" for one EZcal Max, or an ezcal-start option;
     ''' changes: lines that replace the lines of controller.txt starting with the same two words.</summary>
@@ -71,10 +70,10 @@ Public NotInheritable Class Session
     ''' starts it once: under Mono the message loop runs on after the main window closes inside a
     ''' nested DoEvents (which takes the quit message), and a second UI thread beside it misses wake-ups.</summary>
     Public Sub Start()
-        UiThread = New Thread(Sub() GenericHid.My.MyProject.Application.Run(New String() {}))
-        UiThread.SetApartmentState(ApartmentState.STA)
-        UiThread.IsBackground = True
-        UiThread.Start()
+        Dim uiThread As New Thread(Sub() GenericHid.My.MyProject.Application.Run(New String() {}))
+        uiThread.SetApartmentState(ApartmentState.STA)
+        uiThread.IsBackground = True
+        uiThread.Start()
         WaitFor(Function()
                     Main = Application.OpenForms.OfType(Of GenericHid.FrmMain)().FirstOrDefault(Function(f) Not f.IsDisposed)
                     Return Main IsNot Nothing AndAlso Main.IsHandleCreated
