@@ -26,7 +26,7 @@ Public Class RestartTests
             firstRun.WaitForExit()
             Assert.Equal(0, firstRun.ExitCode)
         End Using
-        Assert.Contains("DEFAULT=SETUPS", File.ReadAllLines(Path.Combine(Session.StartupPath, "DATA_DEFAULT", "M123V010.EXPAND")))
+        Assert.Contains("DEFAULT=SETUPS", File.ReadAllLines(Path.Combine(Session.DataFolder, "M123V010.EXPAND")))
         Assert.Contains("[MESSAGES]", File.ReadAllLines(Path.Combine(Session.StartupPath, "MENUFILES", "M123V010.EZPGT")))
 
         Using second As New Session(fresh:=False)
