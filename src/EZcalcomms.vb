@@ -57,6 +57,8 @@ Module EZcalComms
     Private MyDeviceManagement As New DeviceManagement
     Private MyHid As New Hid
     Private WaitingForReply As Boolean = False
+    ' The comms worker and the reply callback both send requests; one at a time.
+    Private ReadAndWriteLock As New Object
     Private RS232port As SerialPort
     Private DummyStatus As Boolean
 
@@ -204,49 +206,53 @@ Module EZcalComms
     End Sub
 
     Public Sub ReadAndWriteToDevice()
+        SyncLock ReadAndWriteLock
 
-        'called every second when PGO/PGT in use
+            'called every second when PGO/PGT in use
 
-        If FrmMain.ShutdownTheProgram Then
-            System.Windows.Forms.Application.DoEvents()
-            Return
-        End If
+            If FrmMain.ShutdownTheProgram Then
+                System.Windows.Forms.Application.DoEvents()
+                Return
+            End If
 
-        If Not myDeviceDetected Then ' if no device, then no communication ...
-            Exit Sub
-        End If
-
-        If WaitingForReply Then ' if a message has been sent ... then wait for reply!
-            'call timer to reset this in 500mSEC
-            If tmrReadTimeout.Enabled = False Then tmrReadTimeout.Start()
-            Exit Sub
-        End If
-
-        ' stage 300 is HEX transfer
-        ' stage !=300 then exit !
-
-        If EZCOMMSstate < 0 Then
-            If NewEZCOMMSstate = 300 Then
-                EZCOMMSstate = NewEZCOMMSstate
-                NewEZCOMMSstate = 0
-                ' dont exit - phase down to the sending of messages
-            Else
+            If Not myDeviceDetected Then ' if no device, then no communication ...
                 Exit Sub
             End If
-        End If
 
-        If Not myDeviceDetected Then Exit Sub
+            If WaitingForReply Then ' if a message has been sent ... then wait for reply!
+                'call timer to reset this in 500mSEC
+                SyncLock tmrReadTimeout
+                    If tmrReadTimeout.Enabled = False Then tmrReadTimeout.Start()
+                End SyncLock
+                Exit Sub
+            End If
 
-        'at this point, we are ready to send!
+            ' stage 300 is HEX transfer
+            ' stage !=300 then exit !
 
-        If TimeoutRecoveryNeeded Then
-            TimeoutRecoveryNeeded = False
-            ExchangeBinaryInputAndOutputReports("") ' if a timeout then need to flush out the message !
-        Else 'if things are OK
-            Dim msg As String
-            msg = GetNextMessageToSend()
-            If msg <> "" Then ExchangeBinaryInputAndOutputReports(msg) 'if a message to send, send it!
-        End If
+            If EZCOMMSstate < 0 Then
+                If NewEZCOMMSstate = 300 Then
+                    EZCOMMSstate = NewEZCOMMSstate
+                    NewEZCOMMSstate = 0
+                    ' dont exit - phase down to the sending of messages
+                Else
+                    Exit Sub
+                End If
+            End If
+
+            If Not myDeviceDetected Then Exit Sub
+
+            'at this point, we are ready to send!
+
+            If TimeoutRecoveryNeeded Then
+                TimeoutRecoveryNeeded = False
+                ExchangeBinaryInputAndOutputReports("") ' if a timeout then need to flush out the message !
+            Else 'if things are OK
+                Dim msg As String
+                msg = GetNextMessageToSend()
+                If msg <> "" Then ExchangeBinaryInputAndOutputReports(msg) 'if a message to send, send it!
+            End If
+        End SyncLock
 
     End Sub
 
@@ -357,7 +363,6 @@ Module EZcalComms
                 AddCrc(msg)
 
             ElseIf NeedToChangeValueLength = 4 And NeedToChangeValueHex Then
-                NeedToChangeValueHex = False
                 'Value to be writen is actually in TWO parts which have been concatenated
                 'upper part of Item 32bit value
                 msg = msg + Chr(NeedToChangeValueBigValue \ 256 Mod 256) + Chr(NeedToChangeValueBigValue Mod 256)
@@ -1332,6 +1337,7 @@ Module EZcalComms
                         NewEZCOMMSstate = 200
                     End If
                     ' Cleared last: a waiting writer may then set the next address.
+                    NeedToChangeValueHex = False
                     NeedToChangeAValue = False
                 End If
             End If
@@ -1799,11 +1805,13 @@ Module EZcalComms
                     ReDim Preserve InputReportBuffer(MyHid.Capabilities.InputReportByteLength - 1)
 
                     'Read the report buffer of the device.
-                    tmrReadTimeout.Interval = 500  'THIS ALLOWS 1/2 second for a reply to come back
-                    If (MenuData.PGFLASHstate = 3 Or MenuData.PGFLASHstate = 33 Or MenuData.PGFLASHstate = 35) Then
-                        tmrReadTimeout.Interval = 3000  'THIS ALLOWS 3 seconds for a reply to come back
-                    End If
-                    tmrReadTimeout.Start()
+                    SyncLock tmrReadTimeout
+                        tmrReadTimeout.Interval = 500  'THIS ALLOWS 1/2 second for a reply to come back
+                        If (MenuData.PGFLASHstate = 3 Or MenuData.PGFLASHstate = 33 Or MenuData.PGFLASHstate = 35) Then
+                            tmrReadTimeout.Interval = 3000  'THIS ALLOWS 3 seconds for a reply to come back
+                        End If
+                        tmrReadTimeout.Start()
+                    End SyncLock
 
                     If fileStreamdevicedata.CanRead Then 'do the read 
                         fileStreamdevicedata.BeginRead(InputReportBuffer, 0, InputReportBuffer.Length, AddressOf GetInputReportData, InputReportBuffer)
@@ -1832,7 +1840,9 @@ Module EZcalComms
             ReportBuffer = DirectCast(ar.AsyncState, Byte())
 
             fileStreamdevicedata.EndRead(ar)
-            tmrReadTimeout.Stop()
+            SyncLock tmrReadTimeout
+                tmrReadTimeout.Stop()
+            End SyncLock
             If ar.IsCompleted Then
                 reply = ""
                 totallength = ReportBuffer(1)
@@ -1862,7 +1872,9 @@ Module EZcalComms
 
 
         DEBUGWRITETOFILE("!!!!TIMEOUT")
-        tmrReadTimeout.Stop()
+        SyncLock tmrReadTimeout
+            tmrReadTimeout.Stop()
+        End SyncLock
         transferInProgress = False
         TimeoutRecoveryNeeded = True
         EZCOMMSmessagetodisplay = "EZCAL MAX COMMS TIMEOUT!"

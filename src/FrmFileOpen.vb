@@ -239,7 +239,7 @@ Public Class FrmFileOpen
                 i += 1
             End If
         Next
-        While i < j
+        While i <= j
             RecentFilePaths(i) = ""
             RecentFileM(i) = ""
             i += 1

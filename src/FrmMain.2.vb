@@ -345,6 +345,7 @@ Partial Friend Class FrmMain
 
                 PopupX = CInt(Location.X + (Me.Height / 2)) - 250
                 PopupY = CInt(Location.Y + (Me.Width / 2)) - 250
+                PGFLASHlist = FrmPGFLASH.LstPGFLASH
                 PGFLASHinitialize()
 
             Case "STUCKINBOOT"

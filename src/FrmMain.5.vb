@@ -652,7 +652,7 @@ Partial Class FrmMain
         If e.Button = MouseButtons.Right Then
             ' A right click opens the file in Notepad. Other buttons fall through, so a double
             ' click still reaches the refetch handler.
-            System.Diagnostics.Process.Start("notepad.exe", MenuData.PGTfullfilename)
+            System.Diagnostics.Process.Start("notepad.exe", """" & MenuData.PGTfullfilename & """")
             Exit Sub
         End If
     End Sub

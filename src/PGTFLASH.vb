@@ -74,6 +74,7 @@ Module PGTFLASH
                 PGFLASHdisplaymessage = "BAD LINE#" & lncnt.ToString & " (" & ln & ")"
                 FrmMessagePopupText = "BAD LINE#" & lncnt.ToString & " IN " & FrmFileOpen.SplitFilename(PGFLASHfilename)
                 FrmPGFLASH.Close()
+                NewEZCOMMSstate = 2
                 Exit Sub
             End If
         End While

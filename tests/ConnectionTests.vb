@@ -77,7 +77,9 @@ Public Class ConnectionTests
                             viewer = Process.GetProcesses().FirstOrDefault(Function(p) CommandLine(p).Contains("Notepad.exe") AndAlso CommandLine(p).Contains("M123V010.EZPGT"))
                             Return viewer IsNot Nothing
                         End Function, "Notepad", False, 20)
+        Dim given As String = CommandLine(viewer).TrimEnd(ChrW(0)).Split(ChrW(0)).Last()
         viewer.Kill()
+        Assert.Contains("MENUCOUNT=", File.ReadAllText(given))
     End Sub
 
     Private Shared Function CommandLine(ByVal p As Process) As String

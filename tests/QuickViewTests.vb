@@ -68,7 +68,7 @@ Public Class QuickViewTests
     End Sub
 
     <Fact>
-    Public Sub QuickLogWritesCsvRowsUntilStopped()
+    Public Sub QuickLogWritesCsvRowsThroughReplyTimeOutsUntilStopped()
         program.Ui(Sub() main.UserTreeView1.Nodes.Clear())
         Drag(main.TreeViewMainDiags, "BATTERY", main.UserTreeView1)
         program.Post(Sub() main.cmdButtonQuickView1.PerformClick())
@@ -77,6 +77,12 @@ Public Class QuickViewTests
         program.WaitFor(Function() main.txtPopupMessage.Text.StartsWith("QUICKLOG RUNNING - OK TO STOP ...") AndAlso main.PanelPopupMessage.Visible, "the running log")
         Dim csv As String = Directory.GetFiles(Session.DataFolder, "QLOG_M123V010*.EZPGT.CSV").Single()
         program.WaitFor(Function() ReadShared(csv).Length >= 5, "some rows", False)
+        ' Each pause leaves late replies, which the comms must take one at a time.
+        For pause As Integer = 1 To 10
+            program.PauseDevice()
+            Dim resumed As Integer = ReadShared(csv).Length
+            program.WaitFor(Function() ReadShared(csv).Length >= resumed + 5, "rows after time-out " & pause.ToString(), False, 20)
+        Next
         program.Ui(Sub() main.cmdPopupMessageOK.PerformClick())
         program.WaitFor(Function() PGTquickview.QuickLogFetchState = 0, "the log to stop")
         Dim rows As String() = File.ReadAllLines(csv)

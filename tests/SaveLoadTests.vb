@@ -30,6 +30,19 @@ Public Class SaveLoadTests
     End Sub
 
     <Fact>
+    Public Sub SaveDialogOffersEachRecentFileOnce()
+        For k As Integer = 0 To 8
+            SaveSetting("EZPGT2024", "FilesSAVELOAD", "Recent" & k.ToString(), Session.StartupPath & "\DATA_DEFAULT\" & If(k = 3, "QSAVEM123V010", "RECENT" & k.ToString() & ".EZPGT.TXT"))
+            SaveSetting("EZPGT2024", "FilesSAVELOAD", "RecentM" & k.ToString(), "M123")
+        Next
+        program.Ui(Sub() main.cmdButtonSave.PerformClick())
+        Dim dialog As Form = program.WaitForWindow("CREATE SAVELOAD FILE", 90)
+        Dim offered As String() = CType(dialog.Invoke(Function() Session.AllControls(dialog).OfType(Of Button)().Where(Function(b) b.Visible AndAlso b.Text <> "CREATE FILE").Select(Function(b) b.Text).ToArray()), String())
+        dialog.Invoke(Sub() dialog.Close())
+        Assert.Equal(offered.Distinct(), offered)
+    End Sub
+
+    <Fact>
     Public Sub CtrlSQuickSavesWithoutADialog()
         program.Ui(Sub() Session.Raise(main, "KeyDown", New KeyEventArgs(Keys.S Or Keys.Control)))
         Dim saved As String() = program.SavedFile("QSAVE SUCCESSFUL")

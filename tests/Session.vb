@@ -102,6 +102,18 @@ Public NotInheritable Class Session
         End Try
     End Sub
 
+    ''' <summary>Pauses the stand-in controller (SIGSTOP) while during runs and for a second after it,
+    ''' then lets it go on (SIGCONT): the requests sent meanwhile are answered late, after their time-out.</summary>
+    Public Sub PauseDevice(Optional ByVal during As Action = Nothing)
+        Process.Start("pkill", "-STOP -g " & Device.Id.ToString() & " -f EzcalDevice.exe").WaitForExit()
+        Try
+            If during IsNot Nothing Then during()
+            Thread.Sleep(1000)
+        Finally
+            Process.Start("pkill", "-CONT -g " & Device.Id.ToString() & " -f EzcalDevice.exe").WaitForExit()
+        End Try
+    End Sub
+
     ''' <summary>Runs on the UI thread and waits for it.</summary>
     Public Function Ui(Of T)(ByVal f As Func(Of T)) As T
         Return CType(Main.Invoke(f), T)

@@ -122,11 +122,23 @@ Public Class ValueChangeTests
     <Fact>
     Public Sub HexEntryWritesFourBytes()
         ShowTree(main.cmdSetups, main.TreeViewMainSetups, "KEY CODE")
-        Assert.EndsWith("$12345678", program.Ui(Function() Session.Node(main.TreeViewMainSetups, "KEY CODE").Text))
+        Assert.Matches("\$(12345678|0BADF00D)$", program.Ui(Function() Session.Node(main.TreeViewMainSetups, "KEY CODE").Text))
         program.DoubleClick(main.TreeViewMainSetups, "KEY CODE")
         Session.Answer(program.WaitForWindow("HEX ENTRY"), "OK", "CAFE0001")
         WaitForValue(2005, 1)
         Assert.Equal({202S, 254S, 0S, 1S}, {MenuData.AddrValue(2002), MenuData.AddrValue(2003), MenuData.AddrValue(2004), MenuData.AddrValue(2005)})
+    End Sub
+
+    <Fact>
+    Public Sub HexEntryIsWrittenWhenItsReplyTimesOut()
+        ShowTree(main.cmdSetups, main.TreeViewMainSetups, "KEY CODE")
+        program.PauseDevice(Sub()
+                                program.DoubleClick(main.TreeViewMainSetups, "KEY CODE")
+                                Session.Answer(program.WaitForWindow("HEX ENTRY"), "OK", "0BADF00D")
+                                program.WaitFor(Function() EZcalComms.MostRecentTransmitted.StartsWith(ChrW(2) & ChrW(7) & ChrW(210) & ChrW(4)), "the write to 2002 sent", False, 10)
+                            End Sub)
+        WaitForValue(2005, &HD)
+        program.WaitFor(Function() Session.Node(main.TreeViewMainSetups, "KEY CODE").Text.EndsWith("$0BADF00D"), "the new key code in the tree")
     End Sub
 
     <Fact>
