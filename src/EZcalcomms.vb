@@ -1119,6 +1119,7 @@ Module EZcalComms
         End If
 
         'This reroutes the conversion  to read the next message that is waiting in turn
+        '(a HID reply is processed with transferInProgress set: the comms worker sends it)
         If Not transferInProgress And EZCOMMSstate > 0 And Not MenuData.PGTCOMMSMODE Then ReadAndWriteToDevice()
 
     End Sub
@@ -1158,7 +1159,7 @@ Module EZcalComms
 
         If previousTransmitCode > 0 Then
             If previousTransmitCode <> opcodebytecount And previousTransmitCode <> (opcodebytecount - 128) Then
-                Debugger.Break()
+                If Debugger.IsAttached Then Debugger.Break()
             End If
         End If
         'NAK CODE HANDLING
@@ -1681,6 +1682,7 @@ Module EZcalComms
                     MenuData.MachineCodeVpart = "V" + Format(myvalues(2), "000")
                     If Len(MsgIn) < 11 Then
                         MenuData.MachineCodeMpart = "M200" 'Default to fetching menus for 200
+                        tempval64 = 200
                     Else
                         tempval64 = myvalues(8) 'M number
                         If MsgIn.Length > 13 Then
@@ -1851,10 +1853,14 @@ Module EZcalComms
                     reply = reply + Chr(ReportBuffer(kjfg + 1))
                 Next
 
-                transferInProgress = False
-
-                EZCALprocessreply(reply)
-                WaitingForReply = False
+                ' The reply is processed with transferInProgress still set, so that neither the
+                ' comms worker nor the reroute arms the time-out for a message already answered.
+                Try
+                    EZCALprocessreply(reply)
+                Finally
+                    WaitingForReply = False
+                    transferInProgress = False
+                End Try
 
             Else 'no reply
                 If PGTDUMPDEBUGflag Then DEBUGWRITETOFILE("READ TIMEOUT!")
@@ -2105,7 +2111,10 @@ Module EZcalComms
             Do While RS232port.BytesToRead > 0
                 addedRxData = RS232port.BytesToRead
                 If RxIndex + addedRxData > 64 Then
-                    'too much data for the receive buffer
+                    'too much data for the receive buffer: what fits is kept, the rest dropped
+                    RS232port.Read(RxMsg, RxIndex, 64 - RxIndex)
+                    RS232port.DiscardInBuffer()
+                    addedRxData = 64 - RxIndex
                 Else
                     RS232port.Read(RxMsg, RxIndex, addedRxData)
                 End If

@@ -278,7 +278,7 @@ DoneModelDumpChecks:
 
             If PGTmodeldump.ModelDumpEntryCode = "IGNOREBOOT" Then
                 ' Nothing in this form sets IgnoreBootcode back to False.
-                If MsgBox("DANGER: IGNORING BOOT CODE CAN DESTROY CONTROLLERS" & vbCrLf & "ARE YOU SURE?", vbYesNo + vbCritical + vbQuestion) = vbYes Then IgnoreBootcode = True
+                If MsgBox("DANGER: IGNORING BOOT CODE CAN DESTROY CONTROLLERS" & vbCrLf & "ARE YOU SURE?", vbYesNo + vbCritical) = vbYes Then IgnoreBootcode = True
             End If
 
 
@@ -442,6 +442,7 @@ DoneModelDumpChecks:
                         If d >= "A" And d <= "Z" And hexflag Then                               ' unless hex entry (triggered by $) is in progress, 
                             hexvalue = Asc(d) - Asc("A") + 10                                             ' .. then "A"-"Z" represent corresponding hex vals .. 
                             tmp = tmp * 16 + hexvalue
+                            fieldsize = True
                         End If
                         If hexvalue < 0 Then                                            'anything else is not allowed
                             errorflag = True
@@ -453,6 +454,11 @@ ReadMoreDigits:
                     ' error stays set.
                     If tmp > 255 Then
                         tmp = 999
+                        errorflag = True
+                    End If
+                    ' A field after the twentieth is pinned at the last slot in the same way.
+                    If n > 20 And fieldsize Then
+                        n = 20
                         errorflag = True
                     End If
                 Next
@@ -597,12 +603,16 @@ MessageBuilt:
                     If (d >= "A" And d <= "Z") And hexflag Then
                         hexvalue = Asc(d) - Asc("A") + 10
                         tmp = tmp * 16 + hexvalue
+                        fieldsize = True
                     End If
                     If hexvalue < 0 Then : errorflag = True
                     End If
                 End If
 
 ReadMoreDigits:
+                ' A field over 65535 is pinned at 999999, so further digits cannot overflow and
+                ' the checks below refuse it.
+                If tmp > 999999 Then tmp = 999999
             Next index
             If fieldsize Then
                 anarg(n) = tmp
@@ -1238,9 +1248,10 @@ ReadMoreDigits:
         Dim fp As IO.StreamWriter
         Try
             ' Overwrites any earlier backup, in ASCII. If the file can't be opened, the click ends
-            ' with no message.
+            ' with a message.
             fp = My.Computer.FileSystem.OpenTextFileWriter(SAVEfilename, False, System.Text.Encoding.ASCII)
         Catch
+            FrmMessagePopupText = "COULD NOT CREATE FILE " & SAVEfilename
             Exit Sub
         End Try
 

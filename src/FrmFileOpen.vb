@@ -39,6 +39,7 @@ Public Class FrmFileOpen
         Dim NewButtonText As String
         Dim TempPGFLASHOFFLINE(9) As String
         Dim TempPGFLASHOFFLINEM(9) As String
+        Dim TempPGFLASHOFFLINEDate(9) As Date
         Dim prefix As String
         Dim HightlightFirst As Boolean
         '
@@ -130,6 +131,7 @@ Public Class FrmFileOpen
                 If RecentFileM(k) = MachineCodeMpart Then
                     TempPGFLASHOFFLINE(i) = RecentFilePaths(k)
                     TempPGFLASHOFFLINEM(i) = RecentFileM(k)
+                    TempPGFLASHOFFLINEDate(i) = RecentFileDate(k)
                     RecentFilePaths(k) = ""
                     RecentFileM(k) = ""
                     i += 1
@@ -139,6 +141,7 @@ Public Class FrmFileOpen
                 If RecentFilePaths(k) <> "" And RecentFileM(k) <> "" Then
                     TempPGFLASHOFFLINE(i) = RecentFilePaths(k)
                     TempPGFLASHOFFLINEM(i) = RecentFileM(k)
+                    TempPGFLASHOFFLINEDate(i) = RecentFileDate(k)
                     RecentFilePaths(k) = ""
                     RecentFileM(k) = ""
                     i += 1
@@ -147,6 +150,7 @@ Public Class FrmFileOpen
             For k = 0 To j
                 RecentFilePaths(k) = TempPGFLASHOFFLINE(k)
                 RecentFileM(k) = TempPGFLASHOFFLINEM(k)
+                RecentFileDate(k) = TempPGFLASHOFFLINEDate(k)
             Next
             ' now the recent file list has the files that match the currently set machine first
             ' files without an M code are dropped
@@ -201,11 +205,11 @@ Public Class FrmFileOpen
                 If PGFLASHaddedfilename <> "" Then
                     ' extend the PGFLASH list with the new filename without having to reboot
                     ' delete other files with the same prefix
-                    If PGFLASHaddedfilename.IndexOf("_") <> 0 Then
-                        ' The prefix is everything before the first "_" of the full path, folder
-                        ' included. Recorded entries starting with it are removed so the added
-                        ' file replaces its older numbers.
-                        prefix = PGFLASHaddedfilename.Substring(0, PGFLASHaddedfilename.IndexOf("_"))
+                    If PGFLASHaddedfilename.LastIndexOf("_") <> 0 Then
+                        ' The prefix is everything before the last "_" (the one before the
+                        ' sequence number), folder included. Recorded entries starting with it are
+                        ' removed so the added file replaces its older numbers.
+                        prefix = PGFLASHaddedfilename.Substring(0, PGFLASHaddedfilename.LastIndexOf("_"))
                     Else
                         ' A "_" at position 0 leaves no usable prefix, so a string that no path
                         ' starts with is used.
@@ -219,6 +223,7 @@ Public Class FrmFileOpen
                     For k = j - 1 To 0 Step -1
                         RecentFilePaths(k + 1) = RecentFilePaths(k)
                         RecentFileM(k + 1) = RecentFileM(k)
+                        RecentFileDate(k + 1) = RecentFileDate(k)
                     Next
                     RecentFilePaths(0) = PGFLASHaddedfilename
                     RecentFileM(0) = MachineCodeMpart
@@ -236,6 +241,7 @@ Public Class FrmFileOpen
             If RecentFilePaths(k) <> "" Then
                 RecentFilePaths(i) = RecentFilePaths(k)
                 RecentFileM(i) = RecentFileM(k)
+                RecentFileDate(i) = RecentFileDate(k)
                 i += 1
             End If
         Next
@@ -478,10 +484,10 @@ Public Class FrmFileOpen
         If s = "SAVE" Or s = "LOAD" Then s = "SAVELOAD"
         FileWasSelected = True
         If FileType = "SAVE" Or FileType = "QUICKLOG" Then            ' if it is one of the SAVE DIALOGS
-            ' cut the file name at the first "."
+            ' cut the file name at the first "." after the last "\"
             ' the file name endings are added again when the file is saved
             '
-            i = NewFile.IndexOf(".")
+            i = NewFile.IndexOf(".", NewFile.LastIndexOf("\") + 1)
             If i > 0 Then
                 NewFile = NewFile.Remove(i)
             End If
@@ -519,6 +525,7 @@ Public Class FrmFileOpen
             ' removals.
             SaveSetting("EZPGT2024", "Files" + s, "Recent" + j.ToString, NewFile)
             SaveSetting("EZPGT2024", "Files" + s, "RecentM" + j.ToString, sm)
+            If FileType = "PGFLASH" Then SaveSetting("EZPGT2024", "Files" + s, "RecentDate" + j.ToString, CStr(PGFLASHfiledate))
             ' in OFFLINE mode, a SAVE/LOAD file without an M code part is flagged
             If sm = "" And s = "SAVELOAD" And OFFLINEmode > 0 Then OFFLINEmpartmissing = True
             j += 1
@@ -658,8 +665,8 @@ Public Class FrmFileOpen
     End Sub
 
     ''' <summary>
-    ''' Removal is only in memory, and the button stays visible with empty text. The registry
-    ''' changes only when a file is then chosen and RememberFile rewrites the list.
+    ''' Removal is only in memory, and the button is hidden. The registry changes only when a
+    ''' file is then chosen and RememberFile rewrites the list.
     ''' </summary>
     Private Sub ContextMenuClick(index As Integer)
         '
@@ -675,6 +682,7 @@ Public Class FrmFileOpen
                 If a = RecentFilePaths(i) Then                                          ' probably only one instance to delete
                     RecentFilePaths(i) = ""
                     RecentButtons(index).Text = ""                                      ' set button filename associated to empty
+                    RecentButtons(index).Visible = False
                     RecentButtonMenus(index).Items.Clear()                              ' Clear MOST RECENT FILENAMES list
                     '
                 End If

@@ -510,6 +510,7 @@ Public Class FrmGetCurve
         ChartImage = New Bitmap(Chart1.Width, Chart1.Height)
         Dim chrgr As Graphics = Graphics.FromImage(ChartImage)
         Chart1.Printing.PrintPaint(chrgr, New Rectangle(Point.Empty, Chart1.Size))
+        chrgr.Dispose()
         ChartImageCopy = True       ' so parent form can see it
     End Sub
 

@@ -219,8 +219,8 @@ Public Class FrmLoad
                     End If
                 End If
                 ' Only the M part has to match. File M12 with V3 still passes against machine code
-                ' "M12V4".
-                If Not MachineCode.StartsWith(filepartM) Then
+                ' "M12V4", and file M1 does not.
+                If filepartM <> MachineCodeMpart Then
                     FrmMessagePopupText = "LOAD ERROR: WRONG CONTROLLER " & filepartM & filepartV & "<>" & MachineCode & " AT LINE " & loadlineinputcount.ToString
                     fileReader.Close()
                     Me.Close()
@@ -249,7 +249,7 @@ Public Class FrmLoad
                     ' "2.5" gives 2.
                     addrx = CInt(Val(addrstring))
                     datax = CInt(Val(datastring))
-                    If datax = 0 And datastring <> "0" Then
+                    If (datax = 0 And datastring <> "0") Or datax > Short.MaxValue Or datax < Short.MinValue Then
                         FrmMessagePopupText = "LOAD ERROR: INVALID VALUE AT LINE " & loadlineinputcount.ToString & "(" & linein & ")!"
                         fileReader.Close()
                         Me.Close()
@@ -293,14 +293,13 @@ Public Class FrmLoad
                             Exit Sub
                         End If
                         ' Data-section addresses are limited to 0..9999.
-                        If addrx > 9999 Then
+                        If addrx > 9999 Or addrx < 0 Then
                             FrmMessagePopupText = "LOAD ERROR: INVALID ADDRESS AT LINE " & loadlineinputcount.ToString & "(" & linein & ")!"
                             fileReader.Close()
                             Me.Close()
                             Exit Sub
                         End If
-                        ' CShort throws on a value outside -32768..32767, and nothing here catches
-                        ' it.
+                        ' The value was checked above to fit a Short.
                         AddrNewValue(addrx) = CShort(datax) 'VALUE FROM LOADED FILE
                     End If
                 End If
@@ -320,8 +319,14 @@ Public Class FrmLoad
                 datastring = datastring.Trim(New Char() {CChar(" ")}) 'trim or val error if e.g. space before 
                 addrx = CInt(Val(addrstring))
                 datax = CInt(Val(datastring))
-                If datax = 0 And datastring <> "0" Then
+                If (datax = 0 And datastring <> "0") Or datax > Short.MaxValue Or datax < Short.MinValue Then
                     FrmMessagePopupText = "LOAD ERROR: INVALID VALUE AT LINE " & loadlineinputcount.ToString & "(" & linein & ")!"
+                    fileReader.Close()
+                    Me.Close()
+                    Exit Sub
+                End If
+                If addrx > 10099 Or addrx < 0 Then
+                    FrmMessagePopupText = "LOAD ERROR: INVALID ADDRESS AT LINE " & loadlineinputcount.ToString & "(A" & linein & ")!"
                     fileReader.Close()
                     Me.Close()
                     Exit Sub
@@ -429,7 +434,7 @@ Public Class FrmLoad
         ' controller regenerates, the list is rebuilt and LOAD must be pressed again for the rest.
         If LOADphase = 1 Or LOADphase = 2 Then '--IF MODEL CHANGES, THEN DO THAT FIRST (need controller GENERATE)
             If addrCUSTload >= 0 Then
-                If AddrValue(addrCUSTload) <> AddrNewValue(addrCUSTload) Then
+                If AddrValue(addrCUSTload) <> AddrNewValue(addrCUSTload) And AddrNewValue(addrCUSTload) >= 0 Then
                     NeedToChangeValueAddr = addrCUSTload
                     NeedToChangeValueLength = 1
                     NeedToChangeValueValue = AddrNewValue(addrCUSTload)
@@ -451,7 +456,7 @@ Public Class FrmLoad
             End If
 
             If AddrStandard >= 0 Then
-                If AddrValue(AddrStandard) <> AddrNewValue(AddrStandard) Then
+                If AddrValue(AddrStandard) <> AddrNewValue(AddrStandard) And AddrNewValue(AddrStandard) >= 0 Then
                     NeedToChangeValueAddr = AddrStandard
                     NeedToChangeValueLength = 1
                     NeedToChangeValueValue = AddrNewValue(AddrStandard)
@@ -470,7 +475,7 @@ Public Class FrmLoad
             End If
 
             If addrMODELload >= 0 Then
-                If AddrValue(addrMODELload) <> AddrNewValue(addrMODELload) Then
+                If AddrValue(addrMODELload) <> AddrNewValue(addrMODELload) And AddrNewValue(addrMODELload) >= 0 Then
                     NeedToChangeValueAddr = addrMODELload
                     NeedToChangeValueLength = 1
                     NeedToChangeValueValue = AddrNewValue(addrMODELload)
@@ -508,7 +513,8 @@ Public Class FrmLoad
         'THIS SECTION IS ENTERED ONLY IF 1ST-RUN BEGINS WITH LOADphase 1 OR 2 BUT NO MODEL/STANDARD/CUSTOMERinfo CHANGES
         addrLIST = 0
         Do While addrLIST <= 10099
-            If (addrLIST = addrCUSTload Or addrLIST = addrMODELload) And OFFLINEmode = 0 Then
+            ' A plain load leaves the standard address, as its list does, once CANCEL has left the model.
+            If (addrLIST = addrCUSTload Or addrLIST = addrMODELload Or (addrLIST = AddrStandard And Not LOADwithcontrol)) And OFFLINEmode = 0 Then
                 'NOP
             Else
                 If AddrNewValue(addrLIST) >= 0 And AddrNewValue(addrLIST) <> AddrValue(addrLIST) Then
@@ -597,7 +603,7 @@ Public Class FrmLoad
                     NeedToFLASHWRITE = True
                     Do While NeedToFLASHWRITE
                         If Volatile.Read(FLASHWRITEhasFailed) = True Then
-                            NeedToChangeAValue = False
+                            NeedToFLASHWRITE = False
                             LstLoad.Items.Add("FAILURE TRYING TO FLASHWRITE ADDR=" & Hex(addrLIST)) '('fail exit)
                             Exit Sub
                         End If

@@ -343,8 +343,8 @@ Partial Friend Class FrmMain
                 ClearAllTrees()
                 Panel1.Visible = False
 
-                PopupX = CInt(Location.X + (Me.Height / 2)) - 250
-                PopupY = CInt(Location.Y + (Me.Width / 2)) - 250
+                PopupX = CInt(Location.X + (Me.Width / 2)) - 250
+                PopupY = CInt(Location.Y + (Me.Height / 2)) - 250
                 PGFLASHlist = FrmPGFLASH.LstPGFLASH
                 PGFLASHinitialize()
 
@@ -435,7 +435,7 @@ AccessFormDone:
         TreeViewMainCals.Nodes.Clear()
         TreeViewMainCals.Refresh()
         TreeViewMainDebug.Nodes.Clear()
-        TreeViewMainCals.Refresh()
+        TreeViewMainDebug.Refresh()
         UserTreeView1.Nodes.Clear()
         UserTreeView1.Refresh()
         UserTreeView2.Nodes.Clear()

@@ -701,8 +701,10 @@ Partial Friend Class FrmMain
         SaveSetting("EZPGT2024", "Startup", "WindowX", Me.Location.X.ToString)
         SaveSetting("EZPGT2024", "Startup", "WindowY", Me.Location.Y.ToString)
 
-        SaveSetting("EZPGT2024", "Startup", "SizeW", Me.Size.Width.ToString)
-        SaveSetting("EZPGT2024", "Startup", "SizeH", Me.Size.Height.ToString)
+        If Me.WindowState <> FormWindowState.Minimized Then
+            SaveSetting("EZPGT2024", "Startup", "SizeW", Me.Size.Width.ToString)
+            SaveSetting("EZPGT2024", "Startup", "SizeH", Me.Size.Height.ToString)
+        End If
 
     End Sub
 

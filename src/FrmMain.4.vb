@@ -51,6 +51,7 @@ Partial Friend Class FrmMain
 				End If
 			Case 2
 				If Time1sec <> Date.Now.ToString Then
+					Time1sec = Date.Now.ToString
 					TimeCalibrationState = 3
 					EachSecondFlag = True
 					If TimeSincePower1ms > 0 Then

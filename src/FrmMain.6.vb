@@ -283,6 +283,8 @@ Partial Class FrmMain
         ' Only the first line is read, to tell the file type apart.
         firstline = LOADreader.ReadLine
         LOADreader.Close()
+        ' ReadLine returns Nothing on an empty file.
+        If firstline Is Nothing Then firstline = ""
 
         ' A "PGT=" file loads only when offline, or when a machine code is known and the comms
         ' state is at least 210.
@@ -356,6 +358,7 @@ Partial Class FrmMain
         Catch
             Exit Sub
         End Try
+        CURVEreader.Close()
 
         GETCURVEfilename = tempstr
         Call PGTgetcurve.GetCurveInitialize()
@@ -553,8 +556,8 @@ Partial Class FrmMain
     Private Sub BackgroundWorkerPopup_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorkerPopup.DoWork
         ' has to be through a delegate routine, so first pass in the values to global variables...
         Dim X, Y As Integer
-        X = CInt(Me.Location.X + Me.Height / 2) - 150
-        Y = CInt(Me.Location.Y + Me.Width / 2) - 150
+        X = CInt(Me.Location.X + Me.Width / 2) - 150
+        Y = CInt(Me.Location.Y + Me.Height / 2) - 150
         ' now call the popup...
 
         'I CAN ONLY ASSUME THAT POPUPS ARE CLOSED BEFORE NEW OPENS... 

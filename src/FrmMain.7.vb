@@ -207,15 +207,16 @@ Partial Friend Class FrmMain
         SilenceSuspended = 1
         lblHelp.Text = "SAVE GETCURVE FILE ..."
         FrmFileOpen.ShowDialog()
+        SilenceSuspended = 0
         If (Not (FrmFileOpen.FileWasSelected)) Then
             GETCURVEfilename = ""
             Exit Sub
         End If
         GETCURVEfilename = FrmFileOpen.NewFile
 
-        ' Everything from the first "." onward is dropped, then the optional sequence number and
-        ' .CRV are added, e.g. CURVE with sequence 42 gives CURVE.0042.CRV.
-        A = GETCURVEfilename.IndexOf(".")
+        ' Everything from the first "." of the file name onward is dropped, then the optional
+        ' sequence number and .CRV are added, e.g. CURVE with sequence 42 gives CURVE.0042.CRV.
+        A = GETCURVEfilename.IndexOf(".", GETCURVEfilename.LastIndexOf("\") + 1)
         If A > 0 Then
             GETCURVEfilename = GETCURVEfilename.Remove(A)
         End If
@@ -310,9 +311,9 @@ Partial Friend Class FrmMain
 
             SAVEfilename = FrmFileOpen.NewFile
 
-            ' Everything from the first "." onward is dropped before the suffix is added. A dot at
-            ' index 0 is kept.
-            c = SAVEfilename.IndexOf(".")
+            ' Everything from the first "." of the file name onward is dropped before the suffix
+            ' is added. A dot at index 0 is kept.
+            c = SAVEfilename.IndexOf(".", SAVEfilename.LastIndexOf("\") + 1)
             If c > 0 Then
                 SAVEfilename = SAVEfilename.Remove(c)
             End If
@@ -718,8 +719,8 @@ SaveEnds:
         End If
         SilenceSuspended = 1
         FrmQuickLog.Message = TEMPstring
-        FrmQuickLog.X = CInt(Me.Location.X + Me.Height / 2) - 150
-        FrmQuickLog.Y = CInt(Me.Location.Y + Me.Width / 2) - 400
+        FrmQuickLog.X = CInt(Me.Location.X + Me.Width / 2) - 150
+        FrmQuickLog.Y = CInt(Me.Location.Y + Me.Height / 2) - 400
         FrmQuickLog.ShowDialog()
         SilenceSuspended = 0
         ' An empty choice means the dialog was cancelled.
@@ -746,7 +747,7 @@ SaveEnds:
         QUICKLOGfilename = FrmFileOpen.NewFile
 
 
-        A = QUICKLOGfilename.IndexOf(".")
+        A = QUICKLOGfilename.IndexOf(".", QUICKLOGfilename.LastIndexOf("\") + 1)
         If A > 0 Then
             QUICKLOGfilename = QUICKLOGfilename.Remove(A)
         End If
@@ -776,6 +777,8 @@ SaveEnds:
         If (A > 0) Then
             FrmMessagePopupText = "QUICKLOG FILE FAILURE! COULD NOT WRITE HEADINGS" + vbCrLf + QUICKLOGfilename
             RefetchMenusFlag = 0
+            QUICKLOGfilewrite.Close()
+            Exit Sub
         End If
 
         ' FAST, or any other choice, means no delay.

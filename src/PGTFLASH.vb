@@ -52,6 +52,7 @@ Module PGTFLASH
                     Else
                     ForceUpdateFilename = PGFLASHfilename
                     FrmMessagePopupText = FrmFileOpen.SplitFilename(PGFLASHfilename) & " NOT FOR THIS MACHINE!"
+                    fileread.Close()
                     FrmPGFLASH.Close()
                     NewEZCOMMSstate = 2
                     Exit Sub
@@ -68,11 +69,12 @@ Module PGTFLASH
                 Continue While
             ElseIf ln.StartsWith("S1") Or ln.StartsWith("S2") Or ln.StartsWith("S3") Then
 
-            ElseIf ln.StartsWith("S9") Then
+            ElseIf ln.StartsWith("S0") Or ln.StartsWith("S5") Or ln.StartsWith("S6") Or ln.StartsWith("S7") Or ln.StartsWith("S8") Or ln.StartsWith("S9") Or (ln.StartsWith("[BOOT") And ln.EndsWith("]")) Then
                 Continue While
             Else
                 PGFLASHdisplaymessage = "BAD LINE#" & lncnt.ToString & " (" & ln & ")"
                 FrmMessagePopupText = "BAD LINE#" & lncnt.ToString & " IN " & FrmFileOpen.SplitFilename(PGFLASHfilename)
+                fileread.Close()
                 FrmPGFLASH.Close()
                 NewEZCOMMSstate = 2
                 Exit Sub
@@ -131,7 +133,7 @@ Module PGTFLASH
                     PGFLASHstate = 999
                 Case 110
                     PGFLASHdisplaymismatch = True
-                    PGFLASHdisplaymessage = "BOOT MISMATCH (ADDR=$" & Hex(PGFLASHaddr + linecount) & " ON LINE " & lncnt.ToString & ")"
+                    PGFLASHdisplaymessage = "BOOT MISMATCH (ADDR=$" & Hex(PGFLASHaddr + byteserrorposition) & " ON LINE " & lncnt.ToString & ")"
                     PGFLASHstate = 111
                 Case 111
                     If PGFLASHdisplaymessage = "" Then
@@ -159,7 +161,7 @@ Module PGTFLASH
                     PGFLASHstate = 999
                 Case 120
                     PGFLASHdisplaymismatch = True
-                    PGFLASHdisplaymessage = "CODE MISMATCH (ADDR=$" & Hex(PGFLASHaddr + linecount) & " ON LINE " & lncnt.ToString
+                    PGFLASHdisplaymessage = "CODE MISMATCH (ADDR=$" & Hex(PGFLASHaddr + byteserrorposition) & " ON LINE " & lncnt.ToString
                     PGFLASHstate = 999
                 Case 998
                     PGFLASHdisplaymessage = "PGFLASH FAILURE!"

@@ -145,7 +145,13 @@ Module PGTchangevalue
                     EZcalComms.NeedToChangeValueLength = 1
                     EZcalComms.NeedToChangeValueValue = convert
                     EZcalComms.NeedToChangeValueHex = False
-                    EZcalComms.NeedToChangeAValue = True
+                    ' Offline, the toggled byte goes straight into the local mirror.
+                    If MenuData.OFFLINEmode > 0 Then
+                        MenuData.AddrValue(addr) = convert
+                        MenuData.AddrUpdated(addr) = True
+                    Else
+                        EZcalComms.NeedToChangeAValue = True
+                    End If
                 End If
                 Exit Sub
             Case 999

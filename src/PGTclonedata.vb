@@ -3,9 +3,9 @@
 ''' file.
 ''' </summary>
 Module PGTclonedata
-    Public CloneData(1000) As Int32
+    Public CloneData(1023) As Int32
     Public CloneFetchState As Int32 = 0
-    Public NewCloneData(1000) As Int32
+    Public NewCloneData(1023) As Int32
     Public OVERLOADFLASHBLOCKSIZE As Int32 = 32
     Public CloneAddrFirst As Int32
     Public CloneAddrLast As Int32
@@ -62,7 +62,7 @@ Module PGTclonedata
                 CloneFetchState = 1004
             End If
         End If
-        If uu(0) = &H3235 Then
+        If uu(0) = &HB5 Then
             CloneFetchState = 1005
         End If
     End Sub

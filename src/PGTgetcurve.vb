@@ -220,12 +220,14 @@ Module PGTgetcurve
                     If FenbedexGetCurve Then
                         If fields(6) <> "" Or fields(0) = "" Or fields(1) = "" Or fields(2) = "" Or fields(3) = "" Or fields(4) = "" Or fields(5) = "" Then
                             MenuData.FrmMessagePopupText = "GETCURVE INVALID PRESSURES ON LINE " & lineNumber.ToString() & vbCrLf & line & vbCrLf & GETCURVEfilename
+                            reader.Close()
                             Return 2006
                         End If
                         While column < 6
                             value = CInt(Val(fields(column)))
                             If value < 0 Or value > 65535 Then
                                 MenuData.FrmMessagePopupText = "GETCURVE INVALID PRESSURE ON LINE " & lineNumber.ToString() & vbCrLf & line & vbCrLf & GETCURVEfilename
+                                reader.Close()
                                 Return 2002
                             End If
                             If column = 0 Then GetCurvePressure(0, height) = value
@@ -240,12 +242,14 @@ Module PGTgetcurve
                     Else
                         If fields(5) <> "" Or fields(0) = "" Or fields(1) = "" Or fields(2) = "" Or fields(3) = "" Or fields(4) = "" Then
                             MenuData.FrmMessagePopupText = "GETCURVE INVALID PRESSURES ON LINE " & lineNumber.ToString() & vbCrLf & line & vbCrLf & GETCURVEfilename
+                            reader.Close()
                             Return 2006
                         End If
                         While column < 5
                             value = CInt(Val(fields(column)))
                             If value < 0 Or value > 65535 Then
                                 MenuData.FrmMessagePopupText = "GETCURVE INVALID PRESSURE ON LINE " & lineNumber.ToString() & vbCrLf & line & vbCrLf & GETCURVEfilename
+                                reader.Close()
                                 Return 2002
                             End If
                             GetCurvePressure(column, height) = value
@@ -265,6 +269,7 @@ Module PGTgetcurve
                             SamplesIndex(sampleSection) += 1
                             If SamplesIndex(sampleSection) > MAXGETCURVESAMPLES Then
                                 MenuData.FrmMessagePopupText = "GETCURVE TOO MANY SAMPLE POINTS ON LINE " & lineNumber.ToString() & vbCrLf & line & vbCrLf & GETCURVEfilename
+                                reader.Close()
                                 Return 2005
                             End If
                             GetCurveSampleH(sampleSection, SamplesIndex(sampleSection)) = height
@@ -272,6 +277,7 @@ Module PGTgetcurve
                         End If
                     Else
                         MenuData.FrmMessagePopupText = "GETCURVE MISSING SAMPLE DATA ON LINE " & lineNumber.ToString() & vbCrLf & line & vbCrLf & GETCURVEfilename
+                        reader.Close()
                         Return 2004
                     End If
                 End If

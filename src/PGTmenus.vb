@@ -16,7 +16,7 @@ Module PGTmenus
     Dim NestingParent(MaximumNesting) As Integer
 
     'SMALL ARRAY INDICATING ACTIVE MENU ITEMS
-    Dim MenuActive(2000) As Boolean
+    Dim MenuActive(65535) As Boolean
 
     Dim TopLevelMenuName As String
 
@@ -72,6 +72,8 @@ Module PGTmenus
 
         'OPEN/CREATE THE FILE WHERE MENU ITEMS WILL BE SAVED FOR THE CONTROLLER
         PGTfileisbad = False
+        ' A fetch that stopped part way left its writer open.
+        If menufile IsNot Nothing Then menufile.Close()
         Try
             menufile = My.Computer.FileSystem.OpenTextFileWriter(PGTfullfilename, False, Encoding.ASCII)
         Catch ex As Exception
@@ -1549,7 +1551,7 @@ Module PGTmenus
         'SEE IF WE ARE STILL MISSING MESSAGES
 
         If FetchMissingMessage < 65535 Then
-            While Not MenuMessages(FetchMissingMessage) Is Nothing
+            While MenuMessages(FetchMissingMessage) <> ""
 
                 FetchMissingMessage += 1
                 If FetchMissingMessage >= 65535 Then Return ""
@@ -1557,7 +1559,7 @@ Module PGTmenus
 
                 If FetchMissingMessage > 3 Then
                     'Look for a run of repeated messages, which indicates failure
-                    If Not MenuMessages(FetchMissingMessage) Is Nothing Then
+                    If MenuMessages(FetchMissingMessage) <> "" Then
                         If (MenuMessages(FetchMissingMessage) = MenuMessages(FetchMissingMessage - 1)) And (MenuMessages(FetchMissingMessage) = MenuMessages(FetchMissingMessage - 2)) Then
                             If FetchMissingMessage < 32768 Then
                                 FetchMissingMessage = 33024
@@ -1783,7 +1785,7 @@ Module PGTmenus
                 End If
 
                 If msg.StartsWith("?") Or msg.StartsWith("UNKNOWN") Or msg.StartsWith("ERROR") Then
-                    If MenuMessages(index) = MenuMessages(index - 1) Then MessageIsFailedToFind = True
+                    If index > 0 AndAlso MenuMessages(index) = MenuMessages(index - 1) Then MessageIsFailedToFind = True
                 End If
 
                 If FetchMissingMessage > 3 Then

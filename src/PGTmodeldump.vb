@@ -171,7 +171,7 @@ Module PGTmodeldump
                 '
             Loop
             '
-            If (KodeWord >= 0) And (KodeWord < 100) Then
+            If KodeWord >= 0 Then
                 If ModelVS <> "" Then
                     EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP INVALID VEHICLE# CHANGE AT END!"
                 Else
@@ -276,7 +276,7 @@ Module PGTmodeldump
                 If ModelDumpCommandString <> "" Then
                     ModelDumpState = 1
                     MessageStr = HandleModelDumpBegin()
-                    If MessageStr <> "" Then
+                    If MessageStr <> "" And MessageStr <> "FAULT" Then
                         EZcalComms.AddCrc(MessageStr)
                         EZcalComms.DEBUGmessage = MessageStr
                         EZcalComms.DEBUGmessageflag = 1
@@ -467,7 +467,7 @@ Module PGTmodeldump
             If ModelDumpState = 2015 Then
                 MsgL = MsgL & " MODEL CAN'T GET TO " & ModelDesired.ToString
             End If
-            If (ModelDumpSelectIndex = 2003) Or (ModelDumpState = 2004) Then
+            If (ModelDumpState = 2003) Or (ModelDumpState = 2004) Then
                 MsgL = MsgL & " WROTE " & LastWrittenModel.ToString & ", WANT " & ModelDesired.ToString & ", GOT " & MenuIndex.ToString
             End If
             EZcalComms.EZCOMMSmessagetodisplay = MsgL

@@ -199,6 +199,7 @@ Module PGTquickview
                 frl = My.Computer.FileSystem.OpenTextFileReader(thefilename)
                 fwr = My.Computer.FileSystem.OpenTextFileWriter(thetempfilename, False, System.Text.Encoding.ASCII)
             Catch
+                If frl IsNot Nothing Then frl.Close()
                 MsgBox("QUICKVIEW FILE " & filename & " COULD NOT BE UPDATED", MsgBoxStyle.Exclamation)
                 Exit Sub
             End Try
@@ -231,6 +232,7 @@ Module PGTquickview
             End If
             fwr = My.Computer.FileSystem.OpenTextFileWriter(thefilename, False, System.Text.Encoding.ASCII)
         Catch
+            If frl IsNot Nothing Then frl.Close()
             MsgBox("QUICKVIEW FILE " & filename & " COULD NOT BE UPDATED", MsgBoxStyle.Exclamation)
             Exit Sub
         End Try
@@ -291,7 +293,7 @@ Module PGTquickview
                 If (msgnum > 0) And (msgnum <= HighestMenuNumber) Then
                     If Not FetchManyIndexString = "" Then FetchManyIndexString &= ","
                     itemnumber += 1
-                    FetchManyItems(itemnumber) = msgnum ' Store as menu index
+                    If itemnumber <= MaxFetchMany Then FetchManyItems(itemnumber) = msgnum ' Store as menu index
 
                     FetchManyIndexString &= msgnum.ToString()
                     FetchManyItemCount += 1
@@ -599,8 +601,9 @@ Module PGTquickview
         ' This reread overwrites both public lists, which is why savediv1 and savediv2 were kept.
         FetchQuickViewFiles(DataFilePath, False)
 
+        ' If the file's list 1 differs from the saved copy, list 1 is not relocated.
         If (InitialQuickView1 <> "") And (InitialQuickView1 <> savediv1) Then
-            Stop
+            If Debugger.IsAttached Then Stop
         Else
             InitialQuickView1 = savediv1
             If InitialQuickView1 <> "" Then

@@ -27,7 +27,10 @@ Public Class ConnectionTests
         Assert.Equal("SOFTWARE            V2.3", program.Ui(Function() Session.Node(main.TreeViewMainDiags, "SOFTWARE").Text))
         Dim battery As String = program.Ui(Function() Session.Node(main.TreeViewMainDiags, "BATTERY").Text)
         Assert.Matches("^BATTERY +1[23]\.\dV$", battery)
+        Dim timeouts As Integer = Count("EZCAL MAX COMMS TIMEOUT!")
         program.WaitFor(Function() Session.Node(main.TreeViewMainDiags, "BATTERY").Text <> battery, "a new battery reading", True, 10)
+        Threading.Thread.Sleep(3000)
+        Assert.Equal(timeouts, Count("EZCAL MAX COMMS TIMEOUT!"))
     End Sub
 
     <Fact>
@@ -66,6 +69,20 @@ Public Class ConnectionTests
         Dim before As Integer = Count("FINISHED FETCHING MENUS (COUNT=38")
         program.Ui(Sub() Session.Raise(program.Main.lblMachineCode, "DoubleClick", EventArgs.Empty))
         program.WaitFor(Function() Count("FINISHED FETCHING MENUS (COUNT=38") > before, "the refetch")
+        program.WaitConnected()
+    End Sub
+
+    <Fact>
+    Public Sub RefetchStartedAgainWhileTheControllerIsSilentFetchesTheMenus()
+        Dim before As Integer = Count("FINISHED FETCHING MENUS (COUNT=38")
+        ' A double-click sets state 20, which opens the menu file and moves on; the second one
+        ' is taken once the controller answers again.
+        program.PauseDevice(Sub()
+                                program.Ui(Sub() Session.Raise(program.Main.lblMachineCode, "DoubleClick", EventArgs.Empty))
+                                program.WaitFor(Function() GenericHid.EZcalComms.EZCOMMSstate <> 20, "the refetch to start")
+                                program.Ui(Sub() Session.Raise(program.Main.lblMachineCode, "DoubleClick", EventArgs.Empty))
+                            End Sub)
+        program.WaitFor(Function() Count("FINISHED FETCHING MENUS (COUNT=38") > before, "the menus fetched", True, 90)
         program.WaitConnected()
     End Sub
 

@@ -39,6 +39,7 @@ Public Class DebugWindowTests
 
     <Fact>
     Public Sub HexWriteStoresEachByteAndReadsBack()
+        Assert.StartsWith("(8)02-03-E8-02-AB-CD-", Send(window.cmdWrite, "$3E8/2=$ABCD")(0))
         Dim written As String() = Send(window.cmdWrite, "$3E8/2=$1234")
         Assert.StartsWith("(8)02-03-E8-02-12-34-", written(0))
         Assert.Equal("W1000/2=18/52=4660", written(1))
@@ -47,8 +48,18 @@ Public Class DebugWindowTests
     End Sub
 
     <Fact>
+    Public Sub RestoreRefusesAnAddressOutsideTheValues()
+        program.WaitCloneFetched()
+        IO.Directory.CreateDirectory(Session.DataFolder)
+        IO.File.WriteAllLines(IO.Path.Combine(Session.DataFolder, "M123V010_PGTCLONE.TXT"), {"PGT=M123", "PGT=V010", "CLONEOK=YES", "A20000=1"})
+        program.Ui(Sub() window.cmdRestore.PerformClick())
+        program.WaitFor(Function() program.Main.txtPopupMessage.Text = "LOAD ERROR: INVALID ADDRESS AT LINE 4(A20000=1)!", "the refusal")
+    End Sub
+
+    <Fact>
     Public Sub RawFrameTakesHexFields()
         Dim sent As String() = Send(window.cmdTXRX, "$3/$E8/$10", "1")
         Assert.StartsWith("(6)01-03-E8-10-", sent(0))
+        Assert.StartsWith("(6)01-03-E8-0A-", Send(window.cmdTXRX, "$3/$E8/$A", "1")(0))
     End Sub
 End Class

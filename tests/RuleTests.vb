@@ -22,6 +22,46 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub CloneFetchStoresEveryBlockOfItsRangeAndStopsOnAnErrorReply()
+        ' Range 1000h..13E3h: 995 bytes, read as 32 blocks of 32.
+        PGTclonedata.CloneDataReceived(Chr(9) & Chr(13) & Chr(2) & Chr(0) & Chr(0) & Chr(&H10) & Chr(0) & Chr(0) & Chr(0) & Chr(&H13) & Chr(&HE3) & Chr(4) & Chr(&H10) & Chr(4) & Chr(&H13))
+        Assert.Equal(1, PGTclonedata.CloneFetchState)
+        For block As Integer = 1 To 32
+            PGTclonedata.CloneDataReceived(Chr(&H35) & Chr(32) & New String(Chr(block), 32))
+        Next
+        Assert.Equal(33, PGTclonedata.CloneFetchState)
+        Dim saved As New IO.MemoryStream()
+        Using writer As New IO.StreamWriter(saved)
+            PGTclonedata.DoTheSaveCloneData(writer)
+        End Using
+        Dim lines As String() = Text.Encoding.UTF8.GetString(saved.ToArray()).Split({vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Equal({"$0013E0=" & String.Concat(Enumerable.Repeat("20", 32)), "EOF"}, lines.Skip(31))
+        PGTclonedata.CloneFetchState = 5
+        PGTclonedata.CloneDataReceived(Chr(&HB5) & Chr(1))
+        Assert.Equal(1005, PGTclonedata.CloneFetchState)
+        PGTclonedata.CloneFetchState = 0
+    End Sub
+
+    <Fact>
+    Public Sub MenuFetchAsksForFarItemsAndForEachMissingMessage()
+        MenuData.MenuNumber = 2001
+        MenuData.MenuFetchState = 1
+        Assert.Equal(Chr(&H1F) & Chr(7) & Chr(&HD1), PGTmenus.SetupFromController())
+        ' After a fetch every message slot is empty; message 0 comes back as "?" text.
+        For i As Integer = 1 To MenuData.MaximumMessages
+            MenuData.MenuMessages(i) = ""
+        Next
+        MenuData.FetchMissingMessage = 0
+        PGTmenus.StoreAMessage(0, "?0")
+        PGTclonedata.CloneDataMaxAllFetched = True
+        MenuData.FetchGroup = 101
+        MenuData.FetchCurrent = False
+        If FrmMain.ElapsedTimer Is Nothing Then FrmMain.ElapsedTimer = Diagnostics.Stopwatch.StartNew()
+        Assert.Equal(" " & Chr(0) & Chr(1), PGTmenus.DataFetchOngoing())
+        EZcalComms.NewEZCOMMSstate = 0
+    End Sub
+
+    <Fact>
     Public Sub MenuFileHeaderIsChecked()
         Dim file As String = Path.Combine(Path.GetTempPath(), "rule-" & Guid.NewGuid().ToString("N") & ".EZPGT")
         Dim cases As New Dictionary(Of String, Integer) From {

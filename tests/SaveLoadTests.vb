@@ -75,6 +75,55 @@ Public Class SaveLoadTests
         program.WaitFor(Function() MenuData.AddrValue(0) = 40 AndAlso MenuData.AddrValue(2) = 33, "the loaded values read back")
     End Sub
 
+    ''' <summary>Drops a save file on LOAD and returns the change list window.</summary>
+    Private Function DropLoad(ByVal ParamArray lines As String()) As FrmLoad
+        program.WaitFor(Function() Not main.BackgroundWorkerPopup.IsBusy, "the previous load to close")
+        program.DropFile(main.cmdButtonLoad, WriteSaveFile(lines))
+        Return CType(program.WaitForDialog(Function(f) TypeOf f Is FrmLoad, "the load list"), FrmLoad)
+    End Function
+
+    Private Sub WaitForListed(ByVal load As FrmLoad, ByVal line As String)
+        program.WaitFor(Function() CBool(load.Invoke(Function() load.LstLoad.Items.Contains(line))), line, False)
+    End Sub
+
+    <Fact>
+    Public Sub LoadWritesNoSpecialAddressThatItsListLeavesOut()
+        ' CANCEL keeps the model: the standard address is left with it, the rest is written.
+        Dim load As FrmLoad = DropLoad("PGT=M123", "PGT=V010", "[EZcalProDATA]", "MODEL=5", "CUST=6", "   3=21", "   5=8", "2000=2")
+        WaitForListed(load, "MODEL NEEDS TO BE UPDATED FIRST - OK TO DO THIS ...")
+        Session.Answer(load, "CANCEL")
+        WaitForListed(load, "IGNORING CHANGED MODEL!")
+        Session.Answer(load, "LOAD")
+        program.WaitFor(Function() main.txtPopupMessage.Text = "WRITTEN 1 VALUES TO CONTROLLER", "the load to finish")
+        program.WaitConnected()
+        Assert.Equal({21S, 7S, 1S}, {MenuData.AddrValue(3), MenuData.AddrValue(5), MenuData.AddrValue(2000)})
+        ' The model is written first; the customer address, which the file gives no value, is left.
+        load = DropLoad("PGT=M123", "PGT=V010", "[EZcalProDATA]", "MODEL=5", "CUST=6", "   5=8")
+        WaitForListed(load, "MODEL NEEDS TO BE UPDATED FIRST - OK TO DO THIS ...")
+        Session.Answer(load, "LOAD")
+        program.WaitFor(Function() main.txtPopupMessage.Text.StartsWith("NOTHING TO CHANGE FROM LOAD"), "the model written")
+        program.WaitConnected()
+        Assert.Equal({8S, 3S}, {MenuData.AddrValue(5), MenuData.AddrValue(6)})
+        Session.Answer(DropLoad("PGT=M123", "PGT=V010", "[EZcalProDATA]", "   5=7"), "LOAD")
+        program.WaitFor(Function() MenuData.AddrValue(5) = 7 AndAlso Not main.BackgroundWorkerPopup.IsBusy, "the model back")
+        program.WaitConnected()
+    End Sub
+
+    <Fact>
+    Public Sub SaveKeepsADotInTheFolderOfTheChosenFile()
+        Dim folder As String = Path.Combine(Session.StartupPath, "SAVE.DIR")
+        Directory.CreateDirectory(folder)
+        SaveSetting("EZPGT2024", "FilesSAVELOAD", "Recent0", Session.StartupPath & "\SAVE.DIR\DOTTED")
+        SaveSetting("EZPGT2024", "FilesSAVELOAD", "RecentM0", "M123")
+        program.Ui(Sub() main.cmdButtonSave.PerformClick())
+        Session.Answer(program.WaitForWindow("CREATE SAVELOAD FILE", 90), "DOTTED")
+        program.WaitFor(Function() main.txtPopupMessage.Text.StartsWith("SAVE SUCCESSFUL") AndAlso main.PanelPopupMessage.Visible, "the save", True, 90)
+        Dim saved As String = program.Ui(Function() main.txtPopupMessage.Text).Split({vbCrLf}, StringSplitOptions.None)(1)
+        program.Ui(Sub() main.cmdPopupMessageOK.PerformClick())
+        Assert.StartsWith("DOTTED", saved)
+        Assert.True(File.Exists(Path.Combine(folder, saved)))
+    End Sub
+
     <Fact>
     Public Sub LoadRefusesBadFilesBeforeWritingAnything()
         Dim cases As New Dictionary(Of String(), String) From {
@@ -82,7 +131,9 @@ Public Class SaveLoadTests
             {{"PGT=M123", "PGT=V010", "[EZcalProDATA]", "   0=abc"}, "LOAD ERROR: INVALID VALUE AT LINE 4(   0=abc)!"},
             {{"PGT=M123", "[EZcalProDATA]", "   0=41"}, "LOAD ERROR: NO PGT=M/V DATA AT LINE 2"},
             {{"PGT=M123", "PGT=V010", "A2000=1"}, "LOAD ERROR: USE CTRL-LOAD FOR CLONE FILES!"},
-            {{"PGT=M123", "PGT=V010", "[EZcalProDATA]", "12000=1"}, "LOAD ERROR: INVALID ADDRESS AT LINE 4(12000=1)!"}}
+            {{"PGT=M123", "PGT=V010", "[EZcalProDATA]", "12000=1"}, "LOAD ERROR: INVALID ADDRESS AT LINE 4(12000=1)!"},
+            {{"PGT=M12", "PGT=V010", "[EZcalProDATA]", "   0=41"}, "LOAD ERROR: WRONG CONTROLLER M12V010<>M123V010 AT LINE 3"},
+            {{"PGT=M123", "PGT=V010", "[EZcalProDATA]", "   0=40000"}, "LOAD ERROR: INVALID VALUE AT LINE 4(   0=40000)!"}}
         For Each bad As KeyValuePair(Of String(), String) In cases
             Dim file As String = WriteSaveFile(bad.Key)
             program.WaitFor(Function() Not main.BackgroundWorkerPopup.IsBusy, "the previous load to close")
