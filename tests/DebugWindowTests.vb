@@ -57,6 +57,30 @@ Public Class DebugWindowTests
     End Sub
 
     <Fact>
+    Public Sub ModelDumpReportsABadRangeAfterAVehicleChangeWithoutSendingIt()
+        program.WaitFor(Function() MenuData.FetchMissingMessage >= 65535, "the message scan")
+        Try
+            program.Ui(Sub()
+                           For Each key As Keys In {Keys.D, Keys.U, Keys.M, Keys.P, Keys.Enter}
+                               Session.Raise(window.txtCOMMAND, "KeyDown", New KeyEventArgs(key))
+                           Next
+                           window.txtDATA.Text = "V3,5-2"
+                           window.cmdTXRX.PerformClick()
+                       End Sub)
+            program.WaitFor(Function() PGTmodeldump.ModelDumpState = 2010 AndAlso window.cmdTXRX.BackColor = Drawing.Color.Red, "the fault")
+            Assert.False(EZcalComms.lastDEBUGmessagetx.StartsWith("FAULT"))
+        Finally
+            ' A dump keeps the window in dump mode until the program starts again.
+            program.Ui(Sub()
+                           PGTmodeldump.ModelDumpState = 0
+                           window.cmdRead.Enabled = True
+                           window.cmdWrite.Enabled = True
+                       End Sub)
+            program.WaitConnected()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub RawFrameTakesHexFields()
         Dim sent As String() = Send(window.cmdTXRX, "$3/$E8/$10", "1")
         Assert.StartsWith("(6)01-03-E8-10-", sent(0))
