@@ -15,7 +15,7 @@ Module PGTmenus
     Dim FetchMenu(MaximumNesting) As FullMenuItem
     Dim NestingParent(MaximumNesting) As Integer
 
-    'SMALL ARRAY INDICATING ACTIVE MENU ITEMS
+    'ARRAY INDICATING ACTIVE MENU ITEMS, FOR ANY ITEM NUMBER A CONTROLLER CAN LINK TO
     Dim MenuActive(65535) As Boolean
 
     Dim TopLevelMenuName As String
