@@ -60,7 +60,6 @@ Module EZcalComms
     ' The comms worker and the reply callback both send requests; one at a time.
     Private ReadAndWriteLock As New Object
     Private RS232port As SerialPort
-    Private DummyStatus As Boolean
 
     'EZCOMMS STATES 
 
@@ -272,8 +271,8 @@ Module EZcalComms
         If EZCOMMSstate < 0 Then Return ""
 
         Dim msg As String
-        Dim totlarge32 As Integer
-        Dim info32 As Integer
+        Dim number As Integer
+        Dim byteIndex As Integer
 
         If EZCOMMSstate = 300 Then
             msg = PGTFLASH.PGFLASHgetmessage()
@@ -345,13 +344,13 @@ Module EZcalComms
         If NeedToChangeAValue And MenuData.MachineCode <> "" And MenuData.OFFLINEmode = 0 Then
             'a value needs to be changed because the user has pressed a button
             If PGTDUMPDEBUGflag Then
-                Dim opcode2 As String
+                Dim logText As String
                 If NeedToChangeValueHex Then
-                    opcode2 = "WRITING TO " + NeedToChangeValueAddr.ToString + "/" + NeedToChangeValueLength.ToString + "=" + (NeedToChangeValueBigValue * 65536 + NeedToChangeValueValue).ToString
+                    logText = "WRITING TO " + NeedToChangeValueAddr.ToString + "/" + NeedToChangeValueLength.ToString + "=" + (NeedToChangeValueBigValue * 65536 + NeedToChangeValueValue).ToString
                 Else
-                    opcode2 = "WRITING TO " + NeedToChangeValueAddr.ToString + "/" + NeedToChangeValueLength.ToString + "=" + NeedToChangeValueValue.ToString
+                    logText = "WRITING TO " + NeedToChangeValueAddr.ToString + "/" + NeedToChangeValueLength.ToString + "=" + NeedToChangeValueValue.ToString
                 End If
-                DEBUGWRITETOFILE(opcode2)
+                DEBUGWRITETOFILE(logText)
             End If
 
             msg = Chr(2) + Chr(NeedToChangeValueAddr \ 256) + Chr(NeedToChangeValueAddr Mod 256) + Chr(NeedToChangeValueLength)
@@ -370,7 +369,7 @@ Module EZcalComms
                 msg = msg + Chr(NeedToChangeValueValue \ 256 Mod 256) + Chr(NeedToChangeValueValue Mod 256)
                 AddCrc(msg)
             Else
-                For info32 = 1 To NeedToChangeValueLength
+                For byteIndex = 1 To NeedToChangeValueLength
                     msg += Chr(NeedToChangeValueValue)
                 Next
                 AddCrc(msg)
@@ -382,8 +381,8 @@ Module EZcalComms
 
         If NeedToFLASHWRITE And MenuData.MachineCode <> "" And NeedToFLASHWRITEmessage <> "" And MenuData.OFFLINEmode = 0 Then
             If PGTDUMPDEBUGflag Then
-                Dim opcode2 As String = "FLASHWRITING TO " + NeedToChangeValueAddr.ToString + "/" + NeedToChangeValueLength.ToString
-                DEBUGWRITETOFILE(opcode2, NeedToFLASHWRITEmessage)
+                Dim logText As String = "FLASHWRITING TO " + NeedToChangeValueAddr.ToString + "/" + NeedToChangeValueLength.ToString
+                DEBUGWRITETOFILE(logText, NeedToFLASHWRITEmessage)
             End If
             msg = NeedToFLASHWRITEmessage
             AddCrc(msg)
@@ -405,8 +404,8 @@ Module EZcalComms
             'see if machine help needs to be displayed
             If MenuData.MachineHelpMessage = "" Then
                 'see if the message is already fetched
-                totlarge32 = 33024 + MenuData.MachineHelpCode
-                msg = PGTmenus.GetAMessage(totlarge32)
+                number = 33024 + MenuData.MachineHelpCode
+                msg = PGTmenus.GetAMessage(number)
                 If msg = "" Or msg.StartsWith("MSG#") Then
                     Return ""
                 Else 'WE HAVE the message so it is ready to go ... 
@@ -503,8 +502,8 @@ Module EZcalComms
             Case 12 'At this stage, we need to find out what menu structures are needed
 
                 If MenuData.HighestMenuNumber > 0 Then
-                    totlarge32 = MenuData.HighestMenuNumber
-                    msg = Chr(31) + Chr(totlarge32 \ 256) + Chr(totlarge32 Mod 256)
+                    number = MenuData.HighestMenuNumber
+                    msg = Chr(31) + Chr(number \ 256) + Chr(number Mod 256)
                     AddCrc(msg)
                 Else ' nil or bad PGT file
                     MenuData.PGTfileisbad = True
@@ -513,8 +512,8 @@ Module EZcalComms
                 Exit Select
 
             Case 13 'At this stage, we might need more menu structures
-                totlarge32 = MenuData.HighestMenuNumber + 1
-                msg = Chr(31) + Chr(totlarge32 \ 256) + Chr(totlarge32 Mod 256)
+                number = MenuData.HighestMenuNumber + 1
+                msg = Chr(31) + Chr(number \ 256) + Chr(number Mod 256)
                 AddCrc(msg)
                 Exit Select
 
@@ -810,10 +809,10 @@ Module EZcalComms
         End If
 
 
-        Dim opcode2 As String
+        Dim logText As String
         If PGTDUMPDEBUGflag Then
-            opcode2 = "STATE=" + EZCOMMSstate.ToString + " RX LEN=" + reply.Length.ToString
-            DEBUGWRITETOFILE(opcode2, reply)
+            logText = "STATE=" + EZCOMMSstate.ToString + " RX LEN=" + reply.Length.ToString
+            DEBUGWRITETOFILE(logText, reply)
         End If
 
         If reply.Length > 0 And EZCOMMSstate > 1 Then
@@ -826,8 +825,6 @@ Module EZcalComms
                 End If
             End If
         End If
-
-        DummyStatus = False
 
         If PGTgetcurve.GETCURVEpending Then
             If PGTgetcurve.GetCurveReplyOngoing(reply) > 0 Then
@@ -899,7 +896,7 @@ Module EZcalComms
                             MenuData.OFFLINEmode = 0
                             MenuData.ChooseOFFLINEmode = 0
                             FrmFileOpen.GetMostRecentPGFLASH()
-                            FrmDebug.cmdRestoreFileExists()
+                            FrmDebug.CheckRestoreFileExists()
                         Else
                             If EZCOMMSstate = 2 Then
                                 If Not MenuData.MachineStuckInBoot Then
@@ -1131,20 +1128,20 @@ Module EZcalComms
         '             "MostRecentTransmitted" is the most recently transmitted message
         'Upon exit, the global variables have been updated appropriately using this message
 
-        Dim addr2 As Integer '32 bit/extended address 
-        Dim length2 As Integer
-        Dim value2 As Integer
-        Dim opcode As String
-        Dim opcodebytecount As Integer
-        Dim valuesbytecount As Integer
-        Dim t1 As Integer
-        Dim t3 As Integer
+        Dim addr As Integer '32 bit/extended address 
+        Dim length As Integer
+        Dim secondCode As Integer
+        Dim text As String
+        Dim replyCode As Integer
+        Dim byteIndex As Integer
+        Dim flashCode As Integer
+        Dim helpCode As Integer
         Dim previousTransmitCode As Integer
-        Dim infoPartAddr As Integer
+        Dim helpAddr As Integer
 
         If t.StartsWith("VRS") Then Exit Sub
 
-        opcodebytecount = Asc(t(0))
+        replyCode = Asc(t(0))
 
         If MostRecentTransmitted Is Nothing Then
             previousTransmitCode = -1
@@ -1153,22 +1150,22 @@ Module EZcalComms
         End If
 
         If previousTransmitCode = 1 Or previousTransmitCode = 2 Or previousTransmitCode = 32 Then
-            addr2 = Asc(MostRecentTransmitted(1)) * 256 + Asc(MostRecentTransmitted(2))
-            length2 = Asc(MostRecentTransmitted(3))
+            addr = Asc(MostRecentTransmitted(1)) * 256 + Asc(MostRecentTransmitted(2))
+            length = Asc(MostRecentTransmitted(3))
         End If
 
         If previousTransmitCode > 0 Then
-            If previousTransmitCode <> opcodebytecount And previousTransmitCode <> (opcodebytecount - 128) Then
+            If previousTransmitCode <> replyCode And previousTransmitCode <> (replyCode - 128) Then
                 If Debugger.IsAttached Then Debugger.Break()
             End If
         End If
         'NAK CODE HANDLING
         'this checks for out of range message requests - SO another message can be requested when the list is not contiguous ...
-        If opcodebytecount = &H84 Then 'if the fetch fails ... 
+        If replyCode = &H84 Then 'if the fetch fails ... 
             If previousTransmitCode = 4 Then
-                addr2 = Asc(MostRecentTransmitted(1))
-                addr2 = 33024 + addr2
-                If addr2 = MenuData.FetchMissingMessage Then
+                addr = Asc(MostRecentTransmitted(1))
+                addr = 33024 + addr
+                If addr = MenuData.FetchMissingMessage Then
                     EZCOMMSfailmessagetodisplay = ""
                     If MenuData.FetchMissingMessage < 32768 Then
                         MenuData.FetchMissingMessage = 32768
@@ -1183,8 +1180,8 @@ Module EZcalComms
                     Exit Sub
                 End If
             End If
-            addr2 = Asc(MostRecentTransmitted(1))
-            If addr2 = 0 Then
+            addr = Asc(MostRecentTransmitted(1))
+            If addr = 0 Then
                 EZCOMMSmessagetodisplay = "HELP CANNOT BE FETCHED!"
                 MenuData.MachineHelpMessage = "NO HELP AVAILABLE"
 
@@ -1194,77 +1191,77 @@ Module EZcalComms
                 Exit Sub
             End If
             EZCOMMSfailmessagetodisplay = EZCOMMSfailmessagetodisplay + "HELP "
-            EZCOMMSfailmessagetodisplay = EZCOMMSfailmessagetodisplay + addr2.ToString + " "
+            EZCOMMSfailmessagetodisplay = EZCOMMSfailmessagetodisplay + addr.ToString + " "
         End If
 
-        If opcodebytecount = 129 Then 'This refers to a READ REPLY
+        If replyCode = 129 Then 'This refers to a READ REPLY
             If Not PGTclonedata.CloneDataMaxAllFetched Then
-                If addr2 = PGTclonedata.CloneDataMaxTryAddr Then
+                If addr = PGTclonedata.CloneDataMaxTryAddr Then
                     PGTclonedata.CloneDataMaxTryAddr = (PGTclonedata.CloneDataMaxTryAddr \ 100 + 1) * 100
                     Exit Sub
                 End If
             End If
         End If
 
-        If opcodebytecount = &H88 Then 'ACK take this to mean that software is updated
+        If replyCode = &H88 Then 'ACK take this to mean that software is updated
             'software version needs to be reported directly from PGT reply 
-        ElseIf opcodebytecount = &H89 Then
+        ElseIf replyCode = &H89 Then
             'this is a reply to a quick log status query
-        ElseIf opcodebytecount = 139 Or opcodebytecount = 140 Then 'this is when the machine goes offline 
+        ElseIf replyCode = 139 Or replyCode = 140 Then 'this is when the machine goes offline 
             If EZCOMMSstate < 100 Then
                 NewEZCOMMSstate = 200
             End If
 
 
-        ElseIf opcodebytecount = &H8D Then 'NAK so the debug updatetop line is not supported
+        ElseIf replyCode = &H8D Then 'NAK so the debug updatetop line is not supported
             UpdateTopLine = False
             ThisTopLine = "NO EZCAL SUPPORT"
             NewTopLine = ThisTopLine
-        ElseIf opcodebytecount = &H8E Then 'NAK so the debug updatebot line is not supported
+        ElseIf replyCode = &H8E Then 'NAK so the debug updatebot line is not supported
             UpdateBotLine = False
             ThisBottomLine = "NO EZCAL SUPPORT"
             NewBotLine = ThisBottomLine
-        ElseIf opcodebytecount = &H8F Then 'NAK for displaymode
+        ElseIf replyCode = &H8F Then 'NAK for displaymode
             DisplaySupportFail = True
-        ElseIf opcodebytecount = &H92 Then 'SUCCESSFUL COMPLETION OF UPDATED SOFTWARE FETCH
+        ElseIf replyCode = &H92 Then 'SUCCESSFUL COMPLETION OF UPDATED SOFTWARE FETCH
             'software ... nothing to do here.
 
-        ElseIf opcodebytecount = &H9F Then
+        ElseIf replyCode = &H9F Then
             'this is an ACK that the flashwrite has been successfully carried out
-        ElseIf opcodebytecount = &HE3 Then
+        ElseIf replyCode = &HE3 Then
             If EZCOMMSstate = 5 Then
                 NewEZCOMMSstate = 10
             End If
 
-        ElseIf opcodebytecount > 128 And DEBUGmessageflag = 0 Then
+        ElseIf replyCode > 128 And DEBUGmessageflag = 0 Then
             'NAK!!!!!
-            opcodebytecount = opcodebytecount - 128
-            opcode = "COMMS ERROR WITH "
+            replyCode = replyCode - 128
+            text = "COMMS ERROR WITH "
 
-            If opcodebytecount = 1 Then
+            If replyCode = 1 Then
                 'NAK related to read a variable
-                opcode = opcode + "READ "
-                If previousTransmitCode = 1 Then opcode = opcode + addr2.ToString + "/" + length2.ToString + " "
+                text = text + "READ "
+                If previousTransmitCode = 1 Then text = text + addr.ToString + "/" + length.ToString + " "
 
-            ElseIf opcodebytecount = 2 Then
+            ElseIf replyCode = 2 Then
                 'NAK related to write a variable
-                opcode = opcode + "WRITE "
-                If previousTransmitCode = 2 Then opcode = opcode + addr2.ToString + "/" + length2.ToString + " "
+                text = text + "WRITE "
+                If previousTransmitCode = 2 Then text = text + addr.ToString + "/" + length.ToString + " "
                 If NeedToChangeAValue Then
                     Volatile.Write(LoadHasFailed, True)
                 End If
-            ElseIf opcodebytecount = 3 Then
+            ElseIf replyCode = 3 Then
                 'NAK related to status
-                opcode = opcode + "STATUS "
-            ElseIf opcodebytecount = 11 Or opcodebytecount = 12 Or opcodebytecount = 13 Or opcodebytecount = 14 Then
-                opcode = opcode + "EZCAL#" + opcodebytecount.ToString + " "
-            ElseIf opcodebytecount = 32 Then
+                text = text + "STATUS "
+            ElseIf replyCode = 11 Or replyCode = 12 Or replyCode = 13 Or replyCode = 14 Then
+                text = text + "EZCAL#" + replyCode.ToString + " "
+            ElseIf replyCode = 32 Then
                 'THIS IS AN ERROR AND/OR FAILURE!
-                opcode = opcode + "MENUMESSAGE#"
+                text = text + "MENUMESSAGE#"
                 If previousTransmitCode = 32 Then
-                    opcode = opcode + addr2.ToString + " "
+                    text = text + addr.ToString + " "
                     'if multiple messages are requested
-                    If addr2 = MenuData.FetchMissingMessage Then
+                    If addr = MenuData.FetchMissingMessage Then
                         If MenuData.FetchMissingMessage < 32768 Then
                             MenuData.FetchMissingMessage = 32768
                         Else
@@ -1276,29 +1273,29 @@ Module EZcalComms
                     End If
                 End If
 
-            ElseIf opcodebytecount = 54 Then
+            ElseIf replyCode = 54 Then
                 'NAK related to flashwrites
-                opcode = opcode + "FLASHWRITE FAILURE!"
+                text = text + "FLASHWRITE FAILURE!"
                 If NeedToFLASHWRITE Then
                     Volatile.Write(FLASHWRITEhasFailed, True)
                 End If
             Else
-                opcode = opcode + "CODE#" + opcodebytecount.ToString + " "
+                text = text + "CODE#" + replyCode.ToString + " "
             End If
 
-            opcode = opcode + "(FAILCODE=" + Asc(t(1)).ToString + ")"
-            EZCOMMSfailmessagetodisplay = opcode
+            text = text + "(FAILCODE=" + Asc(t(1)).ToString + ")"
+            EZCOMMSfailmessagetodisplay = text
             EZCOMMSstate = -1
             Exit Sub
 
         End If
 
-        If opcodebytecount < 99 Then 'the goal here is to ensure that the RECEIVED message is at least responsive ...
+        If replyCode < 99 Then 'the goal here is to ensure that the RECEIVED message is at least responsive ...
             FrmMain.SecondsOfSilence = 5   'Delay display of message indicating no communications
             FrmMain.CommsIsWorking = True
         End If
 
-        If opcodebytecount = 1 Then 'READ reply
+        If replyCode = 1 Then 'READ reply
             If NeedToFetchHelpLog Then
                 If Asc(t(1)) = MenuData.HELPLOGactualsize Then
                     NeedToFetchHelpLog = False
@@ -1308,22 +1305,22 @@ Module EZcalComms
             End If
         End If
 
-        If opcodebytecount = 2 Then 'WRITE reply
+        If replyCode = 2 Then 'WRITE reply
             If NeedToChangeAValue Then
-                If addr2 = NeedToChangeValueAddr And length2 = NeedToChangeValueLength Then
+                If addr = NeedToChangeValueAddr And length = NeedToChangeValueLength Then
                     ValuesRecentChangeFlag = True
                     FrmDebug.AnAddressWasWritten(NeedToChangeValueAddr, MenuData.AddrValue(NeedToChangeValueAddr), NeedToChangeValueValue)
-                    If (length2 = 1) Then
+                    If (length = 1) Then
                         MenuData.AddrValue(NeedToChangeValueAddr) = CByte(NeedToChangeValueValue)
                         MenuData.AddrUpdated(NeedToChangeValueAddr) = True
                     End If
-                    If (length2 = 2) Then
+                    If (length = 2) Then
                         MenuData.AddrValue(NeedToChangeValueAddr + 0) = CByte(NeedToChangeValueValue \ 256)
                         MenuData.AddrUpdated(NeedToChangeValueAddr + 0) = True
                         MenuData.AddrValue(NeedToChangeValueAddr + 1) = CByte(NeedToChangeValueValue Mod 256)
                         MenuData.AddrUpdated(NeedToChangeValueAddr + 1) = True
                     End If
-                    If (length2 = 4) Then
+                    If (length = 4) Then
                         MenuData.AddrValue(NeedToChangeValueAddr + 0) = CByte(NeedToChangeValueBigValue \ 256)
                         MenuData.AddrUpdated(NeedToChangeValueAddr + 0) = True
                         MenuData.AddrValue(NeedToChangeValueAddr + 1) = CByte(NeedToChangeValueBigValue Mod 256)
@@ -1344,20 +1341,20 @@ Module EZcalComms
             End If
         End If
 
-        If opcodebytecount = 3 Then 'status - take remaining data and update the menudata with the most recent addresses ...
+        If replyCode = 3 Then 'status - take remaining data and update the menudata with the most recent addresses ...
             If EZCOMMSstate >= 200 Then 'Status is permitted only at some stages of the ops!
                 If Asc(t(1)) > 9 Then 'this means that the complete status is there!
-                    For valuesbytecount = 1 To Asc(t(1))
-                        MenuData.AddrValue(9999 + valuesbytecount) = CByte(Asc(t(valuesbytecount + 1)))
-                        MenuData.AddrUpdated(9999 + valuesbytecount) = True
-                    Next valuesbytecount
+                    For byteIndex = 1 To Asc(t(1))
+                        MenuData.AddrValue(9999 + byteIndex) = CByte(Asc(t(byteIndex + 1)))
+                        MenuData.AddrUpdated(9999 + byteIndex) = True
+                    Next byteIndex
 
-                    t1 = Asc(t(6))
-                    t3 = Asc(t(10))
+                    flashCode = Asc(t(6))
+                    helpCode = Asc(t(10))
 
-                    If t1 <> MenuData.MachineFlashCode Or t3 <> MenuData.MachineHelpCode Then
-                        MenuData.MachineFlashCode = t1
-                        MenuData.MachineHelpCode = t3
+                    If flashCode <> MenuData.MachineFlashCode Or helpCode <> MenuData.MachineHelpCode Then
+                        MenuData.MachineFlashCode = flashCode
+                        MenuData.MachineHelpCode = helpCode
                         MenuData.MachineHelpMessage = ""
                         MenuData.MachineHelpChanged = True
                     End If
@@ -1367,7 +1364,7 @@ Module EZcalComms
         End If
 
 
-        If opcodebytecount = &HB Then 'DEBUGCODE#11 REPLY LCD DISPLAY
+        If replyCode = &HB Then 'DEBUGCODE#11 REPLY LCD DISPLAY
             EZcalInDisplayMode = False
             MenuData.AccessLevel = 99
 
@@ -1378,7 +1375,7 @@ Module EZcalComms
         End If
 
 
-        If opcodebytecount = &HF Then 'DEBUGCODE#15 REPLY LCD DISPLAY
+        If replyCode = &HF Then 'DEBUGCODE#15 REPLY LCD DISPLAY
             EZcalInDisplayMode = True
             MenuData.AccessLevel = 99
             MenuData.AccessLevelChanged = True
@@ -1387,31 +1384,31 @@ Module EZcalComms
         End If
 
 
-        If opcodebytecount = &HC Then 'Screen update response ...
+        If replyCode = &HC Then 'Screen update response ...
             UpdateTopLine = True
             UpdateBotLine = True
         End If
 
-        If opcodebytecount = &HD Then 'Update top line
+        If replyCode = &HD Then 'Update top line
 
             UpdateTopLine = False
             RepeatUpdateTopLine = 0
             If Asc(t(2)) > 0 Then RepeatUpdateTopLine = 50 'prepare to repeat
-            opcode = GetStringFromReceivedMessage(t, True)
-            ThisTopLine = opcode
-            NewTopLine = opcode
+            text = GetStringFromReceivedMessage(t, True)
+            ThisTopLine = text
+            NewTopLine = text
 
 
         End If
 
-        If opcodebytecount = &HE Then 'Update bot line
+        If replyCode = &HE Then 'Update bot line
             UpdateBotLine = False
             RepeatUpdateBotLine = 0
             If Asc(t(2)) > 0 Then RepeatUpdateBotLine = 50 'prepare to repeat
-            opcode = GetStringFromReceivedMessage(t, True)
+            text = GetStringFromReceivedMessage(t, True)
             PreviousBottomLine = ThisBottomLine
-            ThisBottomLine = opcode
-            NewBotLine = opcode
+            ThisBottomLine = text
+            NewBotLine = text
 
             If MenuData.MelneVioDebugAccessLevel > 0 Then
                 NewBotLine = "****************"
@@ -1419,30 +1416,30 @@ Module EZcalComms
 
         End If
 
-        If opcodebytecount = 32 Then
+        If replyCode = 32 Then
             If previousTransmitCode = 32 Then
-                addr2 = Asc(MostRecentTransmitted(1)) * 256 + Asc(MostRecentTransmitted(2))
-                opcode = GetStringFromReceivedMessage(t, False)
-                PGTmenus.StoreAMessage(addr2, opcode)
-                If addr2 = NeedToFetchMessage Then NeedToFetchMessage = -1 'this stops repeated fetches!
+                addr = Asc(MostRecentTransmitted(1)) * 256 + Asc(MostRecentTransmitted(2))
+                text = GetStringFromReceivedMessage(t, False)
+                PGTmenus.StoreAMessage(addr, text)
+                If addr = NeedToFetchMessage Then NeedToFetchMessage = -1 'this stops repeated fetches!
             End If
         End If
 
-        If opcodebytecount = &H36 Then 'FlashWrite succeeded or failed
+        If replyCode = &H36 Then 'FlashWrite succeeded or failed
             NeedToFLASHWRITE = False
         End If
 
-        If opcodebytecount = 4 Then 'help message reply
+        If replyCode = 4 Then 'help message reply
             If previousTransmitCode = 4 Then
-                infoPartAddr = Asc(MostRecentTransmitted(1))
-                infoPartAddr = 33024 + infoPartAddr
-                opcode = GetStringFromReceivedMessage(t, True)
+                helpAddr = Asc(MostRecentTransmitted(1))
+                helpAddr = 33024 + helpAddr
+                text = GetStringFromReceivedMessage(t, True)
 
-                value2 = Asc(t(2)) 'secondary message?
-                If value2 > 0 Then opcode = opcode + " (" + Hex(value2 \ 16) + "/" + Hex(value2 Mod 16) + ")"
-                PGTmenus.StoreAMessage(infoPartAddr, opcode)
+                secondCode = Asc(t(2)) 'secondary message?
+                If secondCode > 0 Then text = text + " (" + Hex(secondCode \ 16) + "/" + Hex(secondCode Mod 16) + ")"
+                PGTmenus.StoreAMessage(helpAddr, text)
 
-                If infoPartAddr = NeedToFetchMessage Then NeedToFetchMessage = -1 'this stops repeated fetches!
+                If helpAddr = NeedToFetchMessage Then NeedToFetchMessage = -1 'this stops repeated fetches!
             End If
         End If
 
@@ -1573,8 +1570,8 @@ Module EZcalComms
         'Retain the file handle and the myDeviceDetected state.
         Dim success As Boolean
         Dim guidHID As Guid
-        Dim ReportBufferOut() As Byte = Nothing
         Dim ReportBufferIn() As Byte = Nothing
+        Dim ReportBufferOut() As Byte = Nothing
 
         myDeviceDetected = False
         myDevicePathName = arg
@@ -1629,11 +1626,11 @@ Module EZcalComms
                     EZCOMMSmessagetodisplay = "USB HID FAILURE: Could not connect to device!"
                 Else
                     If (MyHid.Capabilities.InputReportByteLength > 0) Then
-                        ReDim Preserve ReportBufferOut(MyHid.Capabilities.InputReportByteLength - 1)
-                        fileStreamdevicedata = New FileStream(hidHandle, FileAccess.ReadWrite, ReportBufferOut.Length, False)
+                        ReDim Preserve ReportBufferIn(MyHid.Capabilities.InputReportByteLength - 1)
+                        fileStreamdevicedata = New FileStream(hidHandle, FileAccess.ReadWrite, ReportBufferIn.Length, False)
                     End If
                     If (MyHid.Capabilities.OutputReportByteLength > 0) Then
-                        ReDim Preserve ReportBufferIn(MyHid.Capabilities.OutputReportByteLength - 1)
+                        ReDim Preserve ReportBufferOut(MyHid.Capabilities.OutputReportByteLength - 1)
                     End If
 
 
@@ -1656,63 +1653,63 @@ Module EZcalComms
     Private Function ProcessStatus(ByVal MsgIn As String) As String
 
 
-        Dim myvalues(64) As Byte
+        Dim statusBytes(64) As Byte
         Dim i As Integer
-        Dim tempval As Byte
-        Dim tempval64 As Int64
-        Dim opcode, opcode2 As String
+        Dim byteValue As Byte
+        Dim modelNumber As Int64
+        Dim machineCode, logText As String
 
         For i = 1 To MsgIn.Length
             'Put reply into byte array
-            tempval = CByte(Asc(MsgIn(i - 1)))
-            myvalues(i - 1) = tempval
+            byteValue = CByte(Asc(MsgIn(i - 1)))
+            statusBytes(i - 1) = byteValue
 
-            MenuData.AddrValue(9999 + i) = tempval
+            MenuData.AddrValue(9999 + i) = byteValue
             MenuData.AddrUpdated(9999 + i) = True
         Next
 
-        opcode = ""
+        machineCode = ""
 
-        If MsgIn.Length > 1 And myvalues(0) = 3 Then  '3 is the ID for a REPLY of a FULL STATUS
+        If MsgIn.Length > 1 And statusBytes(0) = 3 Then  '3 is the ID for a REPLY of a FULL STATUS
             If CheckCrc(MsgIn) = 0 Then
-                If (MsgIn.Length = myvalues(1) + 4) Then
+                If (MsgIn.Length = statusBytes(1) + 4) Then
                     'ID,DATALENGTH,SOFTWARE,HARDWAREMSB,HARDWARELSB,PLCHI,PLCLO,ALARMS,TEMPLO,TEMPHI,STATUS
 
                     MenuData.MachineStuckInBoot = False
-                    MenuData.MachineCodeVpart = "V" + Format(myvalues(2), "000")
+                    MenuData.MachineCodeVpart = "V" + Format(statusBytes(2), "000")
                     If Len(MsgIn) < 11 Then
                         MenuData.MachineCodeMpart = "M200" 'Default to fetching menus for 200
-                        tempval64 = 200
+                        modelNumber = 200
                     Else
-                        tempval64 = myvalues(8) 'M number
+                        modelNumber = statusBytes(8) 'M number
                         If MsgIn.Length > 13 Then
-                            tempval64 = myvalues(11) * 256 + tempval64
+                            modelNumber = statusBytes(11) * 256 + modelNumber
                         End If
-                        MenuData.MachineCodeMpart = "M" + Format(tempval64, "000") + opcode
+                        MenuData.MachineCodeMpart = "M" + Format(modelNumber, "000") + machineCode
                     End If
 
-                    opcode = MenuData.MachineCodeMpart + MenuData.MachineCodeVpart
+                    machineCode = MenuData.MachineCodeMpart + MenuData.MachineCodeVpart
 
                     If (PGTDUMPDEBUGflag) Then
-                        opcode2 = "STATE=" + EZCOMMSstate.ToString + " CONNECT=" + opcode
-                        DEBUGWRITETOFILE(opcode2)
+                        logText = "STATE=" + EZCOMMSstate.ToString + " CONNECT=" + machineCode
+                        DEBUGWRITETOFILE(logText)
                     End If
-                    If tempval64 >= 251 And tempval64 <= 256 Then
-                        opcode = "" 'NO MACHINE IS UNKNOWN
+                    If modelNumber >= 251 And modelNumber <= 256 Then
+                        machineCode = "" 'NO MACHINE IS UNKNOWN
                     End If
 
-                    If tempval64 < 100 Then 'Stuck in downloader
-                        opcode = ""
+                    If modelNumber < 100 Then 'Stuck in downloader
+                        machineCode = ""
                         MenuData.MachineStuckInBoot = True
                     End If
                 End If
             End If
             'reported menu checksum
             If MsgIn.Length >= 20 Then
-                MenuData.ControllerMenuChecksum = myvalues(15) * 256 + myvalues(16)
+                MenuData.ControllerMenuChecksum = statusBytes(15) * 256 + statusBytes(16)
             End If
         End If
-        Return opcode
+        Return machineCode
     End Function
 
     Private Sub ExchangeBinaryInputAndOutputReports(ByVal sendmsg As String)
@@ -1723,7 +1720,7 @@ Module EZcalComms
         Dim ReportBuffer() As Byte = Nothing
         Static NoLogging As Boolean = False
         Dim LoggingString As String
-        Dim DummyFlag As Boolean = False
+        Dim writeSucceeded As Boolean = False
         If PGTDUMPDEBUGflag And MenuData.PGFLASHstate = 0 Then
             If sendmsg = "" Then
                 If Not NoLogging Then
@@ -1776,18 +1773,18 @@ Module EZcalComms
                 If fileStreamdevicedata.CanWrite Then
                     Try
                         fileStreamdevicedata.Write(ReportBuffer, 0, ReportBuffer.Length)
-                        DummyFlag = True
+                        writeSucceeded = True
                     Catch
 
                     End Try
 
                 Else
                     EZCOMMSmessagetodisplay = "USB HID FAILURE: Read attempt (#1) failed!"
-                    DummyFlag = False
+                    writeSucceeded = False
                 End If
 
 
-                If DummyFlag Then
+                If writeSucceeded Then
                 Else
                     hidHandle.Close()
                     myDeviceDetected = False
@@ -1800,7 +1797,7 @@ Module EZcalComms
                 EZCOMMSmessagetodisplay = "USB HID FAILURE: No support for output report!"
             End If
 
-            DummyFlag = False
+            writeSucceeded = False
             If myDeviceDetected Then
 
                 If MyHid.Capabilities.InputReportByteLength > 0 Then
@@ -1835,7 +1832,7 @@ Module EZcalComms
     Private Sub GetInputReportData(ByVal ar As IAsyncResult)
         'this subroutine expects static length input reports returned from the device.
         Dim ReportBuffer() As Byte = Nothing 'local variable that will be initialised upon call
-        Dim kjfg As Integer
+        Dim i As Integer
         Dim totallength As Integer
         Dim reply As String
         Try
@@ -1849,8 +1846,8 @@ Module EZcalComms
                 reply = ""
                 totallength = ReportBuffer(1)
                 If totallength > 63 Then totallength = 63
-                For kjfg = 1 To totallength
-                    reply = reply + Chr(ReportBuffer(kjfg + 1))
+                For i = 1 To totallength
+                    reply = reply + Chr(ReportBuffer(i + 1))
                 Next
 
                 ' The reply is processed with transferInProgress still set, so that neither the
@@ -1891,42 +1888,40 @@ Module EZcalComms
 
     Public Sub DEBUGWRITETOFILE(ByVal stext As String, Optional ByVal sdata As String = "")
         ' this code writes to the recent debug messages and the debug file
-        Static dummy As String
-        Static AMMEND As Boolean
+        Static lastText As String
+        Static repeatNoted As Boolean
         Dim t As Integer
 
-        If DummyStatus Then Exit Sub
-
-        If (dummy = stext) Then
-            If AMMEND Then Exit Sub
-            AMMEND = True
+        If (lastText = stext) Then
+            If repeatNoted Then Exit Sub
+            repeatNoted = True
             RecentDebugMessages(RecentDebugMessagesPtr) = "[REPEATING]"
             RecentDebugMessagesPtr = RecentDebugMessagesPtr + 1
             If RecentDebugMessagesPtr > RecentDebugMessagesSize Then RecentDebugMessagesPtr = 0
             Exit Sub
         Else
-            AMMEND = False
-            dummy = stext
+            repeatNoted = False
+            lastText = stext
         End If
 
-        Dim temp As String
+        Dim line As String
 
-        temp = FrmMain.ElapsedTimer.ElapsedMilliseconds.ToString + " " + stext
+        line = FrmMain.ElapsedTimer.ElapsedMilliseconds.ToString + " " + stext
         If (sdata <> "") Then
-            temp = temp + ": "
+            line = line + ": "
             For Each ch As Char In sdata
                 t = Asc(ch)
-                temp = temp + "\"
-                If t < 16 Then temp = temp + "0"
-                temp = temp + Hex(t)
+                line = line + "\"
+                If t < 16 Then line = line + "0"
+                line = line + Hex(t)
             Next
         End If
-        RecentDebugMessages(RecentDebugMessagesPtr) = temp
+        RecentDebugMessages(RecentDebugMessagesPtr) = line
         RecentDebugMessagesPtr = RecentDebugMessagesPtr + 1
         If RecentDebugMessagesPtr > RecentDebugMessagesSize Then RecentDebugMessagesPtr = 0
         If PGTDUMPDEBUGflag And PGTDUMPDEBUGfile <> "" Then
             Try
-                My.Computer.FileSystem.WriteAllText(PGTDUMPDEBUGfile, temp + vbCrLf, True)
+                My.Computer.FileSystem.WriteAllText(PGTDUMPDEBUGfile, line + vbCrLf, True)
             Catch
             End Try
         End If
@@ -1935,7 +1930,7 @@ Module EZcalComms
     Function CheckCrc(ByVal msg As String) As Integer
         'These are the CRC routines!
         Dim crc As Int64
-        Dim ttdb As Int64
+        Dim byteValue As Int64
         Dim i As Integer
         Dim t As Integer
         Dim u As Integer
@@ -1950,8 +1945,8 @@ Module EZcalComms
         End If
 
         For t = 1 To Len(msg) - 2
-            ttdb = Asc(Mid(msg, t))
-            crc = crc Xor ttdb
+            byteValue = Asc(Mid(msg, t))
+            crc = crc Xor byteValue
             For u = 1 To 8
                 i = CInt(crc And 1)
                 crc = crc \ 2
@@ -1959,17 +1954,17 @@ Module EZcalComms
             Next
         Next t
 
-        ttdb = crc Mod 256
+        byteValue = crc Mod 256
 
-        If (Asc(Right(msg, 2))) <> ttdb Then
+        If (Asc(Right(msg, 2))) <> byteValue Then
             CheckCrc = 2
             Exit Function
         End If
 
-        ttdb = crc \ 256
+        byteValue = crc \ 256
 
 
-        If (Asc(Right(msg, 1))) <> ttdb Then
+        If (Asc(Right(msg, 1))) <> byteValue Then
             CheckCrc = 3
             Exit Function
         End If
@@ -1978,7 +1973,7 @@ Module EZcalComms
 
     Sub AddCrc(ByRef msg As String)
         Dim crc As Int64
-        Dim ttdb As Int64
+        Dim byteValue As Int64
         Dim i As Integer
         Dim t As Integer
         Dim u As Integer
@@ -1986,8 +1981,8 @@ Module EZcalComms
         If msg = "" Then Exit Sub
         crc = 65535
         For t = 1 To Len(msg)
-            ttdb = Asc(Mid(msg, t))
-            crc = crc Xor ttdb
+            byteValue = Asc(Mid(msg, t))
+            crc = crc Xor byteValue
             For u = 1 To 8
                 i = CInt(crc And 1)
                 crc = crc \ 2
@@ -1996,10 +1991,10 @@ Module EZcalComms
         Next t
 
         'Add the regular checksums
-        ttdb = crc Mod 256
-        msg = msg + Chr(CInt(ttdb))
-        ttdb = crc \ 256
-        msg = msg + Chr(CInt(ttdb))
+        byteValue = crc Mod 256
+        msg = msg + Chr(CInt(byteValue))
+        byteValue = crc \ 256
+        msg = msg + Chr(CInt(byteValue))
 
     End Sub
 
@@ -2060,10 +2055,9 @@ Module EZcalComms
         Dim addedRxData As Integer
         Dim RS232RxString As String
         Dim ExpectedReplyLength As Integer
-        Dim ModelDumpStartAt As Integer
-        Dim DebugTransferStopwatch As System.Diagnostics.Stopwatch
-        Dim DebugTimeout As Long
-        Dim SilenceWait As Boolean
+        Dim index As Integer
+        Dim replyStopwatch As System.Diagnostics.Stopwatch
+        Dim replyTimeout As Long
 
         If RS232port.IsOpen = False Then Exit Sub
 
@@ -2079,8 +2073,8 @@ Module EZcalComms
 
         If ReportByteLength > 64 Then ReportByteLength = 64 'MAXIMUM length of message allowed
 
-        For ModelDumpStartAt = 0 To ReportByteLength - 1
-            TxMsg(ModelDumpStartAt) = CByte(Asc(tx(ModelDumpStartAt)))
+        For index = 0 To ReportByteLength - 1
+            TxMsg(index) = CByte(Asc(tx(index)))
         Next
 
         If EZCOMMSstate = 300 Then
@@ -2091,19 +2085,18 @@ Module EZcalComms
 
         RS232port.Write(TxMsg, 0, ReportByteLength)
         MostRecentTransmitted = tx
-        DebugTransferStopwatch = Stopwatch.StartNew()
-        DebugTimeout = 100 'Default timeout at 100mseCONDS - to allow for transfer to go to i2c bus
+        replyStopwatch = Stopwatch.StartNew()
+        replyTimeout = 100 'Default timeout at 100mseCONDS - to allow for transfer to go to i2c bus
 
         If MenuData.PGFLASHstate = 32 Or MenuData.PGFLASHstate = 33 Or MenuData.PGFLASHstate = 35 Then
             'this is to allow for a large storage buffer to be saved on the AT24C256 eerom
-            DebugTimeout = 3000
+            replyTimeout = 3000
         End If
 
         If MenuData.PGFLASHstate = 3 Or MenuData.PGFLASHstate = 4 Then
-            DebugTimeout = 1000
+            replyTimeout = 1000
         End If
 
-        SilenceWait = False
         RxIndex = 0
         Do
             If RS232port.IsOpen = False Then Exit Sub
@@ -2127,26 +2120,26 @@ Module EZcalComms
                         ExpectedReplyLength = (ReportByteLength - 3) \ 2
                         ExpectedReplyLength = ExpectedReplyLength + 3
                         If RxIndex = ExpectedReplyLength Then
-                            DebugTimeout = 0
+                            replyTimeout = 0
                         End If
                     End If
                 ElseIf RxMsg(0) < 128 Then 'normal message 
                     If RxIndex = RxMsg(1) + 4 Then
-                        DebugTimeout = 0
+                        replyTimeout = 0
                     End If
                 Else 'error message 
                     If RxIndex = 4 Then
-                        DebugTimeout = 0
+                        replyTimeout = 0
                     End If
                 End If
             End If
 
-        Loop Until DebugTransferStopwatch.ElapsedMilliseconds > DebugTimeout
+        Loop Until replyStopwatch.ElapsedMilliseconds > replyTimeout
         If RxIndex > 0 Then
             'Now output the received data ...
             RS232RxString = ""
-            For ModelDumpStartAt = 0 To RxIndex - 1
-                RS232RxString = RS232RxString + Chr(RxMsg(ModelDumpStartAt))
+            For index = 0 To RxIndex - 1
+                RS232RxString = RS232RxString + Chr(RxMsg(index))
             Next
 
             If TxMsg(0) = Asc("c") And RxMsg(0) = Asc("c") Then
@@ -2172,7 +2165,7 @@ Module EZcalComms
                 End If
                 CommsBaudRate = RS232port.BaudRate
             End If
-            If DebugTimeout > 0 Then
+            If replyTimeout > 0 Then
                 If EZCOMMSstate = 300 Then
                     DEBUGWRITETOFILE("RS232RXtimeout(" + EZCOMMSstate.ToString + "/" + MenuData.PGFLASHstate.ToString + ")", RS232RxString)
                 Else
