@@ -220,7 +220,7 @@ Public Class FrmDebug
                 cmdRead.Enabled = False
                 cmdWrite.Enabled = False
 
-                If AddrModel < 0 Or AddrModel >= 10099 Then
+                If AddrModel < 0 Or AddrModel >= MaxAddresses Then
                     cmdTXRX.BackColor = Color.Red
                     txtDATA.Text = "ADDRMODEL?"
                     ' Each failed check leaves ModelDumpState at 1, so TX/RX still reads DUMP. The
@@ -777,15 +777,15 @@ ReadMoreDigits:
             Exit Sub
         End If
 
-        Dim temptext As String
-        Dim temptextcolor As Color
-        temptext = txtRX.Text           ' debug - if controller error message arrives right after reply, let check "ANAERR" to attrib error to main button too
+        Dim sentCaption As String
+        Dim replyColor As Color
+        sentCaption = txtRX.Text           ' debug - if controller error message arrives right after reply, let check "ANAERR" to attrib error to main button too
 
         If DEBUGmessageflag > 0 Or DEBUGmessage = "" Then
             If PGTDUMPDEBUGflag = True Then DEBUGWRITETOFILE("DEBUGRX SILENCE", "")
             txtRX.Text = "NO REPLY"
             txtDecode.Text = ""
-            temptextcolor = Color.Red
+            replyColor = Color.Red
         Else
             If PGTDUMPDEBUGflag = True Then DEBUGWRITETOFILE("DEBUGRX", DEBUGmessage)
             txtmessage = "(" & DEBUGmessage.Length.ToString & ")"
@@ -799,7 +799,7 @@ ReadMoreDigits:
                 If index < DEBUGmessage.Length - 1 Then txtmessage += "-"
             Next
             txtRX.Text = txtmessage
-            temptextcolor = Color.Green
+            replyColor = Color.Green
             ' Decoding pairs the reply with lastDEBUGmessagetx, the frame actually sent, not with
             ' the text boxes.
             txtDecode.Text = DebugDecode(DEBUGmessage)
@@ -808,9 +808,9 @@ ReadMoreDigits:
 
         ' The RX caption saved above names the button that sent the frame, so only that button
         ' turns green or red.
-        If temptext = "TX...RX..." Then cmdTXRX.BackColor = temptextcolor
-        If temptext = "READ..." Then cmdRead.BackColor = temptextcolor
-        If temptext = "WRITE..." Then cmdWrite.BackColor = temptextcolor
+        If sentCaption = "TX...RX..." Then cmdTXRX.BackColor = replyColor
+        If sentCaption = "READ..." Then cmdRead.BackColor = replyColor
+        If sentCaption = "WRITE..." Then cmdWrite.BackColor = replyColor
         ' Cleared after every reply, so a later frame decoded as a write cannot update AddrValue.
         DebugNeedToChangeAValue = False
     End Sub
@@ -897,7 +897,7 @@ ReadMoreDigits:
                                 respstr += anarg(index + 3).ToString
                                 If index < n Then respstr += "/"
                                 If DebugNeedToChangeAValue = True Then
-                                    If addr >= 0 And addr < 10099 And anarg(index + 3) < 256 Then
+                                    If addr >= 0 And addr < MaxAddresses And anarg(index + 3) < 256 Then
                                         ' Called before AddrValue changes, so it receives the
                                         ' value from before the write.
                                         AnAddressWasWritten(addr, AddrValue(addr), anarg(index + 3))                         ' defined in FormMain
@@ -923,7 +923,7 @@ ReadMoreDigits:
                                 respstr += anarg(index + 3).ToString
                                 If index < n Then respstr += "/"
                                 If DebugNeedToChangeAValue = True Then
-                                    If addr >= 0 And addr < 10099 And anarg(index + 3) < 256 Then
+                                    If addr >= 0 And addr < MaxAddresses And anarg(index + 3) < 256 Then
                                         ValuesRecentChangeFlag = True
                                         AddrValue(addr + index - 1) = anarg(index + 3)
                                         AddrUpdated(addr + index - 1) = True
@@ -1153,15 +1153,13 @@ ReadMoreDigits:
         txtstring &= "EZPGT TRICK DUMP END:" & vbCrLf
 
         txtstring &= vbCrLf & vbCrLf & "EZPGT RECENT COMMS DUMP START:" & vbCrLf
-        ' RecentDebugMessages is a ring of 1001 slots (0-1000). Walking from
-        ' RecentDebugMessagesPtr round to it again visits each slot once in ring order, skipping
-        ' empty ones.
+        ' Walking the RecentDebugMessages ring from RecentDebugMessagesPtr round to it again visits
+        ' each slot once in ring order, skipping empty ones.
         index = EZcalComms.RecentDebugMessagesPtr
         Do
             If EZcalComms.RecentDebugMessages(index) <> "" Then txtstring &= EZcalComms.RecentDebugMessages(index) & vbCrLf
             index += 1
-            ' This wrap bound must match the array size and the clear loop in cmdClearDebug_Click.
-            If index > 1000 Then index = 0
+            If index > EZcalComms.RecentDebugMessagesSize Then index = 0
         Loop Until index = EZcalComms.RecentDebugMessagesPtr
         txtstring &= "EZPGT RECENT COMMS DUMP END:" & vbCrLf
         ' The start and end lines keep the text from being empty, which Clipboard.SetText rejects.
@@ -1172,7 +1170,7 @@ ReadMoreDigits:
         Dim index As Integer
         lstDebug.Items.Clear()
         ' Empties every slot and restarts the pointer at 0.
-        For index = 0 To 1000
+        For index = 0 To EZcalComms.RecentDebugMessagesSize
             EZcalComms.RecentDebugMessages(index) = ""
         Next
         EZcalComms.RecentDebugMessagesPtr = 0
@@ -1241,7 +1239,7 @@ ReadMoreDigits:
             savefolder = Application.StartupPath & "\DATA_" & DataFilePath
         End If
 
-        ' cmdRestore_Click and cmdRestoreFileExists build this same name, so all three must change
+        ' cmdRestore_Click and CheckRestoreFileExists build this same name, so all three must change
         ' together.
         SAVEfilename = savefolder & "\" & MachineCode & "_PGTCLONE.TXT"
 
@@ -1306,7 +1304,7 @@ ReadMoreDigits:
     ''' stays "" if there is no machine or the open fails. CloneFileHighlight is reset on every
     ''' call.
     ''' </summary>
-    Public Sub cmdRestoreFileExists()
+    Public Sub CheckRestoreFileExists()
         Dim loadfolder As String
         Dim fp As IO.StreamReader
 

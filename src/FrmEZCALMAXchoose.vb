@@ -10,18 +10,16 @@ Public Class FrmEZCALMAXchoose
         ' Each entry adds 40, so three give 65 + 3*40 = 185; MinimumSize raises anything under
         ' 250.
         Height = 65      'reset form height each time form is activated
-        Dim buttonindex As Integer = 0
         ' EZCALMAXindex is a count and must not exceed nine; entry i-1 goes on button i, so
         ' ButtonClick(i) names entry i-1.
         For i As Integer = 1 To EZcalComms.EZCALMAXindex
             If PGTCOMMSMODE Then
-                EZCALMAXbuttons(buttonindex).Text = EZcalComms.EZCALMAXpathname(i - 1)
+                EZCALMAXbuttons(i - 1).Text = EZcalComms.EZCALMAXpathname(i - 1)
             Else
-                EZCALMAXbuttons(buttonindex).Text = EZcalComms.EZCALMAXusbversion(i - 1).ToString
+                EZCALMAXbuttons(i - 1).Text = EZcalComms.EZCALMAXusbversion(i - 1).ToString
             End If
-            EZCALMAXbuttons(buttonindex).Visible = True     'show button
+            EZCALMAXbuttons(i - 1).Visible = True     'show button
             Height = Height + 40      'increase form size as buttons are displayed
-            buttonindex = buttonindex + 1
         Next
         ' Toggling raises the form once without leaving it always on top.
         TopMost = True          'attempt to bring form to top
