@@ -25,9 +25,9 @@ Public Class FrmFileOpen
     ''' <summary>
     ''' Each array has ten slots, index 0 to RecentFileCount, and index 0 is the most recent.
     ''' </summary>
-    Private RecentFilePaths(9) As String            ' array of most recent file only
-    Private RecentFileM(9) As String                ' array of most recent file M codes
-    Private RecentFileDate(9) As Date               ' array of most recent file date
+    Private RecentFilePaths(RecentFileCount) As String            ' array of most recent file only
+    Private RecentFileM(RecentFileCount) As String                ' array of most recent file M codes
+    Private RecentFileDate(RecentFileCount) As Date               ' array of most recent file date
     Dim PGFLASHaddedfilename As String              ' more recent PGFLASH file found on disk, not yet recorded in the recent PGFLASH list
     '
     Private Sub FrmFileOpen_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -37,14 +37,14 @@ Public Class FrmFileOpen
         '
         Dim i, j, k, n As Integer
         Dim NewButtonText As String
-        Dim TempPGFLASHOFFLINE(9) As String
-        Dim TempPGFLASHOFFLINEM(9) As String
-        Dim TempPGFLASHOFFLINEDate(9) As Date
+        Dim ReorderedPaths(RecentFileCount) As String
+        Dim ReorderedM(RecentFileCount) As String
+        Dim ReorderedDate(RecentFileCount) As Date
         Dim prefix As String
-        Dim HightlightFirst As Boolean
+        Dim HighlightFirst As Boolean
         '
         FileWasSelected = False
-        HightlightFirst = False
+        HighlightFirst = False
         ' filetypes: CLONE, PGFLASH, LOAD, GETCURVELOAD, GETCURVESAVE, SAVE: loaddialog and savedialog for setting Filetype before showing form
         '
         NewButtonText = FileType
@@ -84,7 +84,7 @@ Public Class FrmFileOpen
         If FileType = "SAVE" Or FileType = "GETCURVESAVE" Or FileType = "QUICKLOG" Then j = j - 1
         '
         Me.Height = 95
-        For k = 0 To 9
+        For k = 0 To RecentFileCount
             RecentButtons(k).Text = ""
             RecentButtons(k).Visible = False
             RecentButtonMenus(k).Items.Clear()
@@ -92,8 +92,8 @@ Public Class FrmFileOpen
             ' set RecentFiles lists to nothing
             RecentFilePaths(k) = ""
             RecentFileM(k) = ""
-            TempPGFLASHOFFLINE(k) = ""
-            TempPGFLASHOFFLINEM(k) = ""
+            ReorderedPaths(k) = ""
+            ReorderedM(k) = ""
             ' 1/1/1995 stands for "no date recorded"; dates are only read for PGFLASH.
             RecentFileDate(k) = #1/1/1995#
         Next
@@ -125,13 +125,13 @@ Public Class FrmFileOpen
         ' followed by the other files that have an M code
         '
         If MachineCodeMpart <> "" Then
-            ' The two Temp arrays serve only as scratch storage for this reorder.
+            ' The Reordered arrays serve only as scratch storage for this reorder.
             i = 0
             For k = 0 To j
                 If RecentFileM(k) = MachineCodeMpart Then
-                    TempPGFLASHOFFLINE(i) = RecentFilePaths(k)
-                    TempPGFLASHOFFLINEM(i) = RecentFileM(k)
-                    TempPGFLASHOFFLINEDate(i) = RecentFileDate(k)
+                    ReorderedPaths(i) = RecentFilePaths(k)
+                    ReorderedM(i) = RecentFileM(k)
+                    ReorderedDate(i) = RecentFileDate(k)
                     RecentFilePaths(k) = ""
                     RecentFileM(k) = ""
                     i += 1
@@ -139,18 +139,18 @@ Public Class FrmFileOpen
             Next
             For k = 0 To j
                 If RecentFilePaths(k) <> "" And RecentFileM(k) <> "" Then
-                    TempPGFLASHOFFLINE(i) = RecentFilePaths(k)
-                    TempPGFLASHOFFLINEM(i) = RecentFileM(k)
-                    TempPGFLASHOFFLINEDate(i) = RecentFileDate(k)
+                    ReorderedPaths(i) = RecentFilePaths(k)
+                    ReorderedM(i) = RecentFileM(k)
+                    ReorderedDate(i) = RecentFileDate(k)
                     RecentFilePaths(k) = ""
                     RecentFileM(k) = ""
                     i += 1
                 End If
             Next
             For k = 0 To j
-                RecentFilePaths(k) = TempPGFLASHOFFLINE(k)
-                RecentFileM(k) = TempPGFLASHOFFLINEM(k)
-                RecentFileDate(k) = TempPGFLASHOFFLINEDate(k)
+                RecentFilePaths(k) = ReorderedPaths(k)
+                RecentFileM(k) = ReorderedM(k)
+                RecentFileDate(k) = ReorderedDate(k)
             Next
             ' now the recent file list has the files that match the currently set machine first
             ' files without an M code are dropped
@@ -229,7 +229,7 @@ Public Class FrmFileOpen
                     RecentFileM(0) = MachineCodeMpart
                     ' The added file carries the current M code, so it becomes the first button of
                     ' the first group and is the one coloured orange.
-                    HightlightFirst = True
+                    HighlightFirst = True
                 End If
             End If
         End If
@@ -265,9 +265,9 @@ Public Class FrmFileOpen
                             RecentButtons(n).Visible = True
                             RecentButtonMenus(n).Items.Add(RecentFilePaths(k))
                             Me.Height = Me.Height + 40                              ' expand the form size per added file
-                            If HightlightFirst Then
+                            If HighlightFirst Then
                                 RecentButtons(n).BackColor = Color.Orange
-                                HightlightFirst = False
+                                HighlightFirst = False
                             End If
                         End If
                         n = n + 1
@@ -319,7 +319,7 @@ Public Class FrmFileOpen
         TopMost = True
         TopMost = False
     End Sub
-    Private Sub cmdCommandsFilename_Click(sender As Object, e As EventArgs) Handles ButtonNewFile.Click
+    Private Sub ButtonNewFile_Click(sender As Object, e As EventArgs) Handles ButtonNewFile.Click
         '
         ' BUTTON TO SHOW THE FILE DIALOG fOR CREATING OR OPENING ANY TYPE OF FILE
         ' Results are applied in the appropriate directory based on file type
@@ -500,7 +500,7 @@ Public Class FrmFileOpen
                 PGFLASHaddedfilename = ""
             Else
                 ' eliminate the added file from the list, since it was not selected
-                For i = 0 To 9
+                For i = 0 To RecentFileCount
                     If RecentFilePaths(i) IsNot Nothing Then
                         If RecentFilePaths(i) = PGFLASHaddedfilename Then RecentFilePaths(i) = ""
                     End If
@@ -530,7 +530,7 @@ Public Class FrmFileOpen
             If sm = "" And s = "SAVELOAD" And OFFLINEmode > 0 Then OFFLINEmpartmissing = True
             j += 1
             '
-            For i = 0 To 9                                                                                  ' the new filename is number 0
+            For i = 0 To RecentFileCount                                                                                  ' the new filename is number 0
                 ' Other copies of the new file are skipped so it appears once.
                 If RecentFilePaths(i) = NewFile Then                                                        ' skip all other instances of the new file
                     '
@@ -678,7 +678,7 @@ Public Class FrmFileOpen
             Dim a As String
             Dim i As Integer
             a = RecentButtonMenus(index).Items(0).Text
-            For i = 0 To 9
+            For i = 0 To RecentFileCount
                 If a = RecentFilePaths(i) Then                                          ' probably only one instance to delete
                     RecentFilePaths(i) = ""
                     RecentButtons(index).Text = ""                                      ' set button filename associated to empty
@@ -713,9 +713,9 @@ Public Class FrmFileOpen
         ' returns the highest named file in the same folder with the same prefix if it is named higher than fl,
         ' or if it was written more than 30 seconds after fldate; otherwise returns ""
         '
-        Dim s, s1, s2, s3 As String
-        Dim s4 As String
-        Dim dt1, dt2 As Date
+        Dim s, lastChar, folder As String
+        Dim prefixName As String
+        Dim lastWrite, recordedPlus30s As Date
 
         ' In VB an empty string equals Nothing, so "" also returns here.
         If fl = Nothing Then
@@ -725,34 +725,32 @@ Public Class FrmFileOpen
         '
         ' remove the file extension from the last "."
         '
-        s1 = ""
-        s2 = ""
+        lastChar = ""
         ' Example: "C:\F\ABC_0012X.SREC" loses ".SREC", then the "X", then the digits. That leaves
         ' s = "C:\F\ABC_", with the "_" kept because the loop exits before removing it.
         While s <> ""
-            s2 = s.Substring(s.Length - 1)
+            lastChar = s.Substring(s.Length - 1)
             s = s.Remove(s.Length - 1)
-            s1 = s2 + s1
-            If s2 = "." Then Exit While
+            If lastChar = "." Then Exit While
         End While
         ' a trailing "X" before the extension is ignored
         If s.EndsWith("X") Then s = s.Remove(s.Length - 1)
         '
         While s <> ""
-            s2 = s.Substring(s.Length - 1)
+            lastChar = s.Substring(s.Length - 1)
             ' going backwards, only numerals are allowed until the "_"
-            If s2 = "_" Then Exit While
-            If s2 < "0" Or s2 > "9" Then Return ""
+            If lastChar = "_" Then Exit While
+            If lastChar < "0" Or lastChar > "9" Then Return ""
             s = s.Remove(s.Length - 1)
         End While
         '
-        If s2 <> "_" Then Return ""
+        If lastChar <> "_" Then Return ""
         '
         ' s is now the path plus the file prefix ending in "_"
-        s3 = s                                                                      ' prefix
-        s4 = SplitFilename(s)                                                       ' filename without preceding path
-        ' s3 keeps the folder with its trailing "\", so "C:\F\ABC_" gives "C:\F\".
-        s3 = s3.Remove(s3.Length - s4.Length)                                       ' just the path plus to end of the dividing "\" between path and filename
+        folder = s
+        prefixName = SplitFilename(s)                                                       ' filename without preceding path
+        ' The folder keeps its trailing "\", so "C:\F\ABC_" gives "C:\F\".
+        folder = folder.Remove(folder.Length - prefixName.Length)                                       ' just the path plus to end of the dividing "\" between path and filename
         '
         ' Look for all files with that path and the same fileprefix
         '
@@ -766,7 +764,7 @@ Public Class FrmFileOpen
             ' width: _0010 beats _0009, but _10 sorts below _9. The match includes the folder, and
             ' any extension sharing the prefix counts. A folder that cannot be listed leaves
             ' result empty.
-            For Each fullfile In My.Computer.FileSystem.GetFiles(s3)
+            For Each fullfile In My.Computer.FileSystem.GetFiles(folder)
                 If fullfile.StartsWith(s) Then
                     If fullfile > result Then result = fullfile
                 End If
@@ -774,14 +772,14 @@ Public Class FrmFileOpen
         Catch
         End Try
         If result = "" Then Return ""
-        dt1 = File.GetLastWriteTime(result)
+        lastWrite = File.GetLastWriteTime(result)
         '
         If result > fl Then Return result           ' higher name ends with more recent sequence number
         '
         ' the same file is more recent if it was written more than 30 seconds after the recorded date
         '
-        dt2 = fldate.Add(New TimeSpan(0, 0, 0, 30, 0))
-        If dt1.CompareTo(dt2) > 0 Then Return result
+        recordedPlus30s = fldate.Add(New TimeSpan(0, 0, 0, 30, 0))
+        If lastWrite.CompareTo(recordedPlus30s) > 0 Then Return result
         Return ""
     End Function
     ''' <summary>
@@ -791,37 +789,34 @@ Public Class FrmFileOpen
     Public Function CheckMoreRecentPGFLASHfilenameonly(fl As String) As String
         ' returns the highest named PGFLASH file in the same folder with the same prefix, if it is named higher than fl
         ' otherwise returns ""
-        Dim s, s1, s2, s3 As String
-        Dim s4 As String
-        Dim dt1 As Date
+        Dim s, lastChar, folder As String
+        Dim prefixName As String
         '
         ' remove the file extension from the last "."
         '
         s = fl
-        s1 = ""
-        s2 = ""
+        lastChar = ""
         While s <> ""
-            s2 = s.Substring(s.Length - 1)
+            lastChar = s.Substring(s.Length - 1)
             s = s.Remove(s.Length - 1)
-            s1 = s2 + s1
-            If s2 = "." Then Exit While
+            If lastChar = "." Then Exit While
         End While
         '
         While s <> ""
-            s2 = s.Substring(s.Length - 1)
+            lastChar = s.Substring(s.Length - 1)
             ' going backwards, only numerals are allowed until the "_"
-            If s2 = "_" Then Exit While
-            If s2 < "0" Or s2 > "9" Then Return ""
+            If lastChar = "_" Then Exit While
+            If lastChar < "0" Or lastChar > "9" Then Return ""
             s = s.Remove(s.Length - 1)
         End While
         '
         ' no "_" found: the fl file is not a pgflash file
-        If s2 <> "_" Then Return ""
+        If lastChar <> "_" Then Return ""
         '
         ' s is now the path plus the file prefix ending in "_"
-        s3 = s
-        s4 = SplitFilename(s)                                                               ' filename prefix, no extension + "_"
-        s3 = s3.Remove(s3.Length - s4.Length)                                               ' path + "\"
+        folder = s
+        prefixName = SplitFilename(s)                                                               ' filename prefix, no extension + "_"
+        folder = folder.Remove(folder.Length - prefixName.Length)                                               ' path + "\"
         '
         ' Look for all files with the same path and the same "_" filename prefix
         '
@@ -830,7 +825,7 @@ Public Class FrmFileOpen
         ' find the highest ordered file
         '
         Try
-            For Each fullfile In My.Computer.FileSystem.GetFiles(s3)
+            For Each fullfile In My.Computer.FileSystem.GetFiles(folder)
                 If fullfile.StartsWith(s) Then
                     If fullfile > result Then result = fullfile
                 End If
@@ -841,7 +836,6 @@ Public Class FrmFileOpen
         ' IF the result is empty, there is no file with the same prefix in this path
         '
         If result = "" Then Return ""
-        dt1 = File.GetLastWriteTime(result)
         '
         If result > fl Then Return result
         Return ""
@@ -863,7 +857,7 @@ Public Class FrmFileOpen
         Dim i As Integer
         Dim fl As String, flm As String
         Dim fldt As Date
-        For i = 0 To 9
+        For i = 0 To RecentFileCount
             fl = GetSetting("EZPGT2024", "FilesPGFLASH", "Recent" + i.ToString, "")
             flm = GetSetting("EZPGT2024", "FilesPGFLASH", "RecentM" + i.ToString, "")
             fldt = CDate(GetSetting("EZPGT2024", "FilesPGFLASH", "RecentDate" + i.ToString, "#1/1/1995#"))
