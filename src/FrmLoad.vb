@@ -2,7 +2,6 @@ Option Explicit On
 Option Strict On
 Imports System.IO
 Imports System.Threading
-Imports System.Net.Sockets
 Imports Microsoft.VisualBasic.FileIO
 
 ''' <summary>
@@ -30,7 +29,7 @@ Public Class FrmLoad
     ''' -1 marks an address the file did not set. A negative value read from the file therefore
     ''' counts as not loaded in every later check.
     ''' </summary>
-    Dim AddrNewValue(10099) As Short
+    Dim AddrNewValue(MaxAddresses) As Short
     ''' <summary>
     ''' Both stay -1 until a MODEL= or CUST= line is read; a second such line is rejected.
     ''' </summary>
@@ -46,7 +45,7 @@ Public Class FrmLoad
         Dim lookstate As Integer
         Dim CloneCanHandleThisCLONEsection As Boolean
         Dim eq1 As Integer
-        Dim SS1 As String
+        Dim hexText As String
         Dim addrstring As String
         Dim datastring As String
         Dim addrx As Integer
@@ -74,7 +73,7 @@ Public Class FrmLoad
         End Try
 
         ' Cleared before parsing so values from an earlier load cannot count as changes.
-        For addr = 0 To 10099
+        For addr = 0 To MaxAddresses
             AddrNewValue(addr) = -1
         Next
 
@@ -241,9 +240,9 @@ Public Class FrmLoad
                     End If
                     addrstring = linein.Substring(0, eq1)
                     ' Trimming also matters for the "0" comparisons below.
-                    addrstring = addrstring.Trim(New Char() {CChar(" ")}) 'trim or val error if e.g. space before 
-                    datastring = linein.Substring(CInt(eq1 + 1))
-                    datastring = datastring.Trim(New Char() {CChar(" ")}) 'trim or val error if e.g. space before 
+                    addrstring = addrstring.Trim(New Char() {" "c}) 'trim or val error if e.g. space before 
+                    datastring = linein.Substring(eq1 + 1)
+                    datastring = datastring.Trim(New Char() {" "c}) 'trim or val error if e.g. space before 
                     ' Val gives 0 for text it cannot read, so 0 is accepted only when the text is
                     ' exactly "0". "abc" and "00" fail, while "12abc" reads as 12. CInt rounds, so
                     ' "2.5" gives 2.
@@ -314,9 +313,9 @@ Public Class FrmLoad
                     Exit Sub
                 End If
                 addrstring = linein.Substring(0, eq1)
-                addrstring = addrstring.Trim(New Char() {CChar(" ")}) 'trim or val error if e.g. space before 
-                datastring = linein.Substring(CInt(eq1 + 1))
-                datastring = datastring.Trim(New Char() {CChar(" ")}) 'trim or val error if e.g. space before 
+                addrstring = addrstring.Trim(New Char() {" "c}) 'trim or val error if e.g. space before 
+                datastring = linein.Substring(eq1 + 1)
+                datastring = datastring.Trim(New Char() {" "c}) 'trim or val error if e.g. space before 
                 addrx = CInt(Val(addrstring))
                 datax = CInt(Val(datastring))
                 If (datax = 0 And datastring <> "0") Or datax > Short.MaxValue Or datax < Short.MinValue Then
@@ -325,7 +324,7 @@ Public Class FrmLoad
                     Me.Close()
                     Exit Sub
                 End If
-                If addrx > 10099 Or addrx < 0 Then
+                If addrx > MaxAddresses Or addrx < 0 Then
                     FrmMessagePopupText = "LOAD ERROR: INVALID ADDRESS AT LINE " & loadlineinputcount.ToString & "(A" & linein & ")!"
                     fileReader.Close()
                     Me.Close()
@@ -342,18 +341,18 @@ Public Class FrmLoad
                     Exit Sub
                 End If
                 addrstring = linein.Substring(0, eq1)
-                addrstring = addrstring.Trim(New Char() {CChar(" ")}) 'trim or val error if e.g. space before 
-                datastring = linein.Substring(CInt(eq1 + 1))
-                datastring = datastring.Trim(New Char() {CChar(" ")}) 'trim or val error if e.g. space before 
+                addrstring = addrstring.Trim(New Char() {" "c}) 'trim or val error if e.g. space before 
+                datastring = linein.Substring(eq1 + 1)
+                datastring = datastring.Trim(New Char() {" "c}) 'trim or val error if e.g. space before 
 
                 ' The round trip through Hex only accepts exactly six uppercase hex digits:
                 ' "00A1F0" passes, "A1F0" and "00a1f0" fail.
                 addr = CInt(Val("&h" & addrstring))
-                SS1 = Hex(addr)
-                Do While SS1.Length < 6
-                    SS1 = "0" & SS1
+                hexText = Hex(addr)
+                Do While hexText.Length < 6
+                    hexText = "0" & hexText
                 Loop
-                If SS1 <> addrstring Then
+                If hexText <> addrstring Then
                     FrmMessagePopupText = "LOAD ERROR: INVALID ADDRESS AT LINE " & loadlineinputcount.ToString & "($" & addrstring & ")!"
                     fileReader.Close()
                     Me.Close()
@@ -384,11 +383,11 @@ Public Class FrmLoad
                 ' starting at the line's address.
                 Do While datastring.Length > 1
                     eq1 = CInt(Val("&h" & datastring.Substring(0, 2)))
-                    SS1 = Hex(eq1)
-                    Do While SS1.Length < 2
-                        SS1 = "0" & SS1
+                    hexText = Hex(eq1)
+                    Do While hexText.Length < 2
+                        hexText = "0" & hexText
                     Loop
-                    If SS1 <> datastring.Substring(0, 2) Then
+                    If hexText <> datastring.Substring(0, 2) Then
                         FrmMessagePopupText = "LOAD ERROR: INVALID BYTE AT LINE " & loadlineinputcount.ToString & "($" & datastring.Substring(0, 2) & ")!"
                         fileReader.Close()
                         Me.Close()
@@ -423,10 +422,10 @@ Public Class FrmLoad
         Dim addrLIST As Integer
         Dim changecountsofar As Integer
         Dim skipcountsofar As Integer
-        Dim I2 As Integer
+        Dim byteAddr As Integer
         Dim snd As String
-        Dim SZ As Integer
-        Dim Sk As Boolean
+        Dim byteValue As Integer
+        Dim skip As Boolean
         changecountsofar = 0
         skipcountsofar = 0
 
@@ -512,7 +511,7 @@ Public Class FrmLoad
 
         'THIS SECTION IS ENTERED ONLY IF 1ST-RUN BEGINS WITH LOADphase 1 OR 2 BUT NO MODEL/STANDARD/CUSTOMERinfo CHANGES
         addrLIST = 0
-        Do While addrLIST <= 10099
+        Do While addrLIST <= MaxAddresses
             ' A plain load leaves the standard address, as its list does, once CANCEL has left the model.
             If (addrLIST = addrCUSTload Or addrLIST = addrMODELload Or (addrLIST = AddrStandard And Not LOADwithcontrol)) And OFFLINEmode = 0 Then
                 'NOP
@@ -523,23 +522,23 @@ Public Class FrmLoad
                         AddrValue(addrLIST) = AddrNewValue(addrLIST)
                         AddrUpdated(addrLIST) = True
                     Else
-                        Sk = False
+                        skip = False
                         If LOADwithcontrol Then '--CALIBRATION LOAD ('write' only differences)
                             ' Three addresses from CloneAddrCaldate and three from CloneAddrHours
                             ' are skipped, so the stored date and hours are not set back.
                             If addrLIST >= 1000 And addrLIST <= 1099 Then 'for watchtypecodes/cats - date/clock only advance, never go back
-                                If addrLIST = CloneAddrCaldate + 0 Or addrLIST = CloneAddrCaldate + 1 Or addrLIST = CloneAddrCaldate + 2 Then Sk = True
-                                If addrLIST = CloneAddrHours + 0 Or addrLIST = CloneAddrHours + 1 Or addrLIST = CloneAddrHours + 2 Then Sk = True
+                                If addrLIST = CloneAddrCaldate + 0 Or addrLIST = CloneAddrCaldate + 1 Or addrLIST = CloneAddrCaldate + 2 Then skip = True
+                                If addrLIST = CloneAddrHours + 0 Or addrLIST = CloneAddrHours + 1 Or addrLIST = CloneAddrHours + 2 Then skip = True
                             End If
                             If addrLIST >= 2000 And addrLIST <= 2099 Then 'written pages (actual readings)              
                                 ' Address 2005 is skipped when the value at 2405 is above 127.
-                                If AddrValue(addrLIST + 400) > 127 Then Sk = True 'N/A in menu system
+                                If AddrValue(addrLIST + 400) > 127 Then skip = True 'N/A in menu system
                             End If
                         End If
                         ' A restore load writes every difference, including the ones skipped
                         ' above.
-                        If LOADwithRestore Then Sk = False
-                        If Sk Then 'SKIPPING
+                        If LOADwithRestore Then skip = False
+                        If skip Then 'SKIPPING
                             skipcountsofar += 1
                         Else
                             NeedToChangeValueAddr = addrLIST
@@ -568,27 +567,27 @@ Public Class FrmLoad
             ' Steps block by block. A block is written when any byte differs, and changecountsofar
             ' counts differing bytes, not blocks.
             Do While addrLIST < CloneAddrLast
-                Sk = True
-                For I2 = addrLIST To addrLIST + OVERLOADFLASHBLOCKSIZE - 1
-                    If CloneData(I2 - CloneAddrFirst) <> NewCloneData(I2 - CloneAddrFirst) Then
-                        Sk = False
+                skip = True
+                For byteAddr = addrLIST To addrLIST + OVERLOADFLASHBLOCKSIZE - 1
+                    If CloneData(byteAddr - CloneAddrFirst) <> NewCloneData(byteAddr - CloneAddrFirst) Then
+                        skip = False
                         changecountsofar += 1
                     End If
                 Next
-                If Sk = False Then
+                If skip = False Then
 
                     ' Command "6", then address bits 8-15, bits 0-7, the block size, then bits 16
                     ' and up. &H012340 sends &H23, &H40, size, &H01.
                     snd = "6" & Chr(addrLIST \ 256 Mod 256) & Chr(addrLIST Mod 256) & Chr(OVERLOADFLASHBLOCKSIZE) _
                         & Chr(addrLIST \ 65536)
-                    For I2 = addrLIST To addrLIST + OVERLOADFLASHBLOCKSIZE - 1
-                        SZ = NewCloneData(I2 - CloneAddrFirst)
+                    For byteAddr = addrLIST To addrLIST + OVERLOADFLASHBLOCKSIZE - 1
+                        byteValue = NewCloneData(byteAddr - CloneAddrFirst)
                         ' A byte still -1 (not in the file) stops the write here. Blocks already
                         ' written stay written.
-                        If SZ >= 0 And SZ <= 255 Then
-                            snd &= Chr(NewCloneData(I2 - CloneAddrFirst))
+                        If byteValue >= 0 And byteValue <= 255 Then
+                            snd &= Chr(NewCloneData(byteAddr - CloneAddrFirst))
                         Else '(fail exit)
-                            LstLoad.Items.Add("FAILURE TRYING TO FLASHWRITE BAD DATA TO ADDR=" & Hex(I2))
+                            LstLoad.Items.Add("FAILURE TRYING TO FLASHWRITE BAD DATA TO ADDR=" & Hex(byteAddr))
                             Exit Sub
                         End If
                     Next
@@ -664,7 +663,7 @@ Public Class FrmLoad
         ' A matching offline file is applied in full at once, with nothing listed, and the form
         ' closes.
         If OFFLINEmode = 2 Then '--load matching source file (not missing)
-            For addrLIST = 0 To 10099
+            For addrLIST = 0 To MaxAddresses
                 If AddrNewValue(addrLIST) >= 0 Then
                     AddrValue(addrLIST) = AddrNewValue(addrLIST)
                     AddrUpdated(addrLIST) = True
@@ -717,7 +716,7 @@ Public Class FrmLoad
 
         LOADphaseskip12 = False
         LOADphase = 3
-        For addrLIST = 0 To 10099
+        For addrLIST = 0 To MaxAddresses
             ' Left out unless offline, because they are counted and written before the rest.
             If (addrLIST = addrCUSTload Or addrLIST = addrMODELload Or addrLIST = AddrStandard) And OFFLINEmode = 0 Then
                 'NOP
@@ -755,7 +754,7 @@ Public Class FrmLoad
 
         ' Every loaded address is passed on, but LoadDisplayChange adds a line only where a menu
         ' item shows a difference.
-        For addrLIST = 0 To 10099
+        For addrLIST = 0 To MaxAddresses
             If (addrLIST = addrCUSTload Or addrLIST = addrMODELload Or addrLIST = AddrStandard) And OFFLINEmode = 0 Then
                 'NOP
             Else
@@ -771,18 +770,18 @@ Public Class FrmLoad
     Private Sub LoadDisplayChange(addr As Integer)
         Dim I As Integer
         Dim mi As Integer
-        Dim SS1 As String
+        Dim itemPath As String
         Dim adrlen As Integer
         Dim leveluponcheck As String
         Dim adroldval As Long
         Dim adrnewval As Long
-        Dim SSS As String
+        Dim line As String
         Dim valueoldtext As String
         Dim valuenewtext As String
         Dim checkready(8) As Short
 
 
-        For mi = 0 To 2000
+        For mi = 0 To MaximumMenus
             If MenuItems(mi).AddrStart = addr Then
                 adrlen = MenuItems(mi).AddrLen
                 adroldval = 0
@@ -798,21 +797,21 @@ Public Class FrmLoad
                     adrnewval = adrnewval And BitMask(MenuItems(mi).DisplayCode)
                 End If
                 If adroldval <> adrnewval Then
-                    SS1 = MenuItems(mi).ItemName
+                    itemPath = MenuItems(mi).ItemName
                     I = mi
                     leveluponcheck = ""
                     ' One leading ">" per level. Each level adds the parent's name in front:
                     ' ">>RATE" under ">SPEED" under "MOTOR" gives "MOTOR SPEED RATE".
-                    Do While SS1.StartsWith(">")
-                        SS1 = SS1.Substring(1)
+                    Do While itemPath.StartsWith(">")
+                        itemPath = itemPath.Substring(1)
                         I = MenuItems(I).Parent
-                        SSS = MenuItems(I).ItemName
-                        Do While SSS.StartsWith(">")
-                            SSS = SSS.Substring(1)
+                        line = MenuItems(I).ItemName
+                        Do While line.StartsWith(">")
+                            line = line.Substring(1)
                         Loop
-                        leveluponcheck = SSS & " " & leveluponcheck 'put at front
+                        leveluponcheck = line & " " & leveluponcheck 'put at front
                     Loop
-                    SS1 = leveluponcheck & SS1
+                    itemPath = leveluponcheck & itemPath
                     ' Repeats until the text has no "MSG#", with no retry limit.
                     Do
                         valueoldtext = GetTextOfValue(MenuItems(mi), adroldval, checkready, adrlen)
@@ -820,8 +819,8 @@ Public Class FrmLoad
                     Do
                         valuenewtext = GetTextOfValue(MenuItems(mi), adrnewval, checkready, adrlen)
                     Loop While valuenewtext.Contains("MSG#")
-                    SSS = SS1 & " CHANGES FROM " & valueoldtext & " TO " & valuenewtext
-                    LstLoad.Items.Add(SSS)
+                    line = itemPath & " CHANGES FROM " & valueoldtext & " TO " & valuenewtext
+                    LstLoad.Items.Add(line)
 
                 End If
             End If
