@@ -195,7 +195,6 @@ Module PGTFLASH
             Case 9
                 PGFLASHstate = 103
             Case 10
-                Dim intransmit As Boolean = False
                 'going to highspeed ...
                 ST = "c" & ">"
             Case 11
@@ -648,8 +647,8 @@ Module PGTFLASH
             End If
         End If
     End Sub
-    Private Function GetFlashEraseMessage(onetwo As Integer) As String
-        If onetwo = 1 Then
+    Private Function GetFlashEraseMessage(pass As Integer) As String
+        If pass = 1 Then
             Select Case FLASHtype
                 Case 32
                     'NEED TO FLASH SECTOR FROM 0 TO 32K ...
@@ -669,7 +668,7 @@ Module PGTFLASH
                     PGFLASHdisplaymessage = "ERASING KE02Z/KE16Z CONTROLLER ..."
                     Return ""
             End Select
-        ElseIf onetwo = 2 Then
+        ElseIf pass = 2 Then
             Select Case FLASHtype
                 Case 12, 122, 1264
                     'NEED TO ERASE FLASH ...
@@ -732,30 +731,30 @@ Module PGTFLASH
     End Function
 
     Private Function ReadHexBytes(ByRef ln As String, cnt As Integer) As Integer
-        Dim HEXs As String = "0123456789ABCDEF"
-        Dim Nibble1 As String, Nibble0 As Integer, Nibble0s As Integer
-        Dim BYTvalue As Long = 0
+        Dim HexDigits As String = "0123456789ABCDEF"
+        Dim NibbleChar As String, Nibble As Integer, HighNibble As Integer
+        Dim Value As Long = 0
         While cnt > 0
             If Microsoft.VisualBasic.Len(ln) < 2 Then
                 PGFLASHstate = 104
                 Return 0
             End If
-            Nibble1 = ln.Substring(0, 1)
+            NibbleChar = ln.Substring(0, 1)
             ln = ln.Substring(1)
-            Nibble0 = InStr(HEXs, Nibble1, CompareMethod.Binary) - 1
-            Nibble0s = Nibble0
+            Nibble = InStr(HexDigits, NibbleChar, CompareMethod.Binary) - 1
+            HighNibble = Nibble
 
-            Nibble1 = ln.Substring(0, 1)
+            NibbleChar = ln.Substring(0, 1)
             ln = ln.Substring(1)
-            Nibble0 = InStr(HEXs, Nibble1, CompareMethod.Binary) - 1
-            If Nibble0 < 0 Or Nibble0 > &HF Or Nibble0s < 0 Or Nibble0s > &HF Then
+            Nibble = InStr(HexDigits, NibbleChar, CompareMethod.Binary) - 1
+            If Nibble < 0 Or Nibble > &HF Or HighNibble < 0 Or HighNibble > &HF Then
                 PGFLASHstate = 105
                 Return 0
             End If
-            BYTvalue = (BYTvalue * 256) + (Nibble0s * 16) + Nibble0
+            Value = (Value * 256) + (HighNibble * 16) + Nibble
             cnt -= 1
         End While
-        Return BYTvalue
+        Return Value
     End Function
     Private Function InBoot(adr As Long) As Integer
         If BOOTversion >= 160 And BOOTversion <= 169 Then

@@ -20,26 +20,26 @@ Module PGTclonedata
 
     ''' <summary>
     ''' Handles one received report. Characters become bytes 0 to 255, and a report of more than 65
-    ''' characters would overflow uu.
+    ''' characters would overflow rxBytes.
     ''' </summary>
     Public Sub CloneDataReceived(ByVal rx As String)
-        Dim uu(64) As Byte
+        Dim rxBytes(64) As Byte
         Dim loopindex, strlen, flashaddress As Int32
         strlen = rx.Length()
         For loopindex = 1 To strlen
-            uu(loopindex - 1) = Asc(rx(loopindex - 1))
+            rxBytes(loopindex - 1) = Asc(rx(loopindex - 1))
         Next
         ' Address reply: bytes 3 to 6 hold the first address and bytes 7 to 10 the last, both
         ' big-endian 32-bit. Bytes 11 to 12 and 13 to 14 hold the caldate and hours addresses.
         ' States above 1000 stop the fetch.
-        If uu(0) = 9 And uu(1) >= 13 Then 'ANSWER TO GETNEXTSPECAFTERXXX
-            If uu(2) < 2 Then
+        If rxBytes(0) = 9 And rxBytes(1) >= 13 Then 'ANSWER TO GETNEXTSPECAFTERXXX
+            If rxBytes(2) < 2 Then
                 CloneFetchState = 1006
             Else
-                CloneAddrCaldate = uu(11) * &H100 + uu(12)
-                CloneAddrHours = uu(13) * &H100 + uu(14)
-                CloneAddrFirst = (((uu(3) * &H100 + uu(4)) * &H100 + uu(5)) * &H100 + uu(6))
-                CloneAddrLast = (((uu(7) * &H100 + uu(8)) * &H100 + uu(9)) * &H100 + uu(10))
+                CloneAddrCaldate = rxBytes(11) * &H100 + rxBytes(12)
+                CloneAddrHours = rxBytes(13) * &H100 + rxBytes(14)
+                CloneAddrFirst = (((rxBytes(3) * &H100 + rxBytes(4)) * &H100 + rxBytes(5)) * &H100 + rxBytes(6))
+                CloneAddrLast = (((rxBytes(7) * &H100 + rxBytes(8)) * &H100 + rxBytes(9)) * &H100 + rxBytes(10))
                 If CloneAddrFirst >= CloneAddrLast Then
                     CloneFetchState = 1002
                 ElseIf CloneAddrLast - CloneAddrFirst > 999 Then
@@ -51,18 +51,18 @@ Module PGTclonedata
         End If
         ' Block reply: byte 1 must equal the block size, and data starts at byte 2. State n stores
         ' block n-1 at offset (n-1)*32, then advances to n+1.
-        If uu(0) = 53 Then '5 IN SECOND BYTE, FROM THE PIC
-            If uu(1) = OVERLOADFLASHBLOCKSIZE Then
+        If rxBytes(0) = 53 Then '5 IN SECOND BYTE, FROM THE PIC
+            If rxBytes(1) = OVERLOADFLASHBLOCKSIZE Then
                 flashaddress = (CloneFetchState - 1) * OVERLOADFLASHBLOCKSIZE
                 For loopindex = 1 To OVERLOADFLASHBLOCKSIZE
-                    CloneData(flashaddress + loopindex - 1) = uu(loopindex + 1)
+                    CloneData(flashaddress + loopindex - 1) = rxBytes(loopindex + 1)
                 Next
                 CloneFetchState += 1
             Else
                 CloneFetchState = 1004
             End If
         End If
-        If uu(0) = &HB5 Then
+        If rxBytes(0) = &HB5 Then
             CloneFetchState = 1005
         End If
     End Sub
@@ -73,24 +73,24 @@ Module PGTclonedata
     ''' before the max-address requests.
     ''' </summary>
     Function CloneDataTXmessage() As String
-        Dim TempInt32, TempAddr As Int32
-        Dim TempString As String
+        Dim tryAddr, blockAddr As Int32
+        Dim request As String
         If CloneFetchState > 0 And CloneFetchState < 100 Then
-            TempAddr = CloneAddrFirst
+            blockAddr = CloneAddrFirst
             ' State 3 with a first address of 010000h requests 010040h.
-            TempAddr += ((CloneFetchState - 1) * OVERLOADFLASHBLOCKSIZE) 'no zero byte
+            blockAddr += ((CloneFetchState - 1) * OVERLOADFLASHBLOCKSIZE) 'no zero byte
             ' Reaching the last address sets state 100 and falls through to the max-address
             ' requests in the same call.
-            If TempAddr >= CloneAddrLast Then
+            If blockAddr >= CloneAddrLast Then
                 CloneFetchState = 100
             Else 'send read sector msg
-                TempString = "5"
+                request = "5"
                 ' Request layout: "5", address bits 15 to 8, bits 7 to 0, block size, then address
                 ' bits 16 and up.
-                TempString = TempString + Chr((TempAddr \ &H100) Mod &H100) + Chr(TempAddr Mod &H100)
-                TempString = TempString + Chr(OVERLOADFLASHBLOCKSIZE)
-                TempString = TempString + Chr((TempAddr \ &H10000))
-                Return TempString
+                request = request + Chr((blockAddr \ &H100) Mod &H100) + Chr(blockAddr Mod &H100)
+                request = request + Chr(OVERLOADFLASHBLOCKSIZE)
+                request = request + Chr((blockAddr \ &H10000))
+                Return request
             End If
         End If
 
@@ -100,42 +100,42 @@ Module PGTclonedata
             ' A group's request repeats on every call until its MaxFetchInGroup drops below the
             ' address last sent, and then the next group starts.
             If CloneDataMaxTryAddr < 100 Then
-                TempInt32 = 0 + MenuData.MaxFetchInGroup(0)
-                If CloneDataMaxTryAddr <= TempInt32 Then
-                    CloneDataMaxTryAddr = TempInt32 'message sent to poke pic to fetch next addr
-                    MenuData.LastFetchAddr = TempInt32 'server looks for timestamp here
-                    TempString = Chr(1) + Chr((TempInt32 \ &H100) Mod &H100) + Chr(TempInt32 Mod &H100) + Chr(1)
-                    Return TempString
+                tryAddr = 0 + MenuData.MaxFetchInGroup(0)
+                If CloneDataMaxTryAddr <= tryAddr Then
+                    CloneDataMaxTryAddr = tryAddr 'message sent to poke pic to fetch next addr
+                    MenuData.LastFetchAddr = tryAddr 'server looks for timestamp here
+                    request = Chr(1) + Chr((tryAddr \ &H100) Mod &H100) + Chr(tryAddr Mod &H100) + Chr(1)
+                    Return request
                 Else
                     CloneDataMaxTryAddr = 100
                 End If
             ElseIf CloneDataMaxTryAddr < 1100 Then
-                TempInt32 = 1000 + MenuData.MaxFetchInGroup(10)
-                If CloneDataMaxTryAddr <= TempInt32 Then
-                    CloneDataMaxTryAddr = TempInt32
-                    MenuData.LastFetchAddr = TempInt32
-                    TempString = Chr(1) + Chr((TempInt32 \ &H100) Mod &H100) + Chr(TempInt32 Mod &H100) + Chr(1)
-                    Return TempString
+                tryAddr = 1000 + MenuData.MaxFetchInGroup(10)
+                If CloneDataMaxTryAddr <= tryAddr Then
+                    CloneDataMaxTryAddr = tryAddr
+                    MenuData.LastFetchAddr = tryAddr
+                    request = Chr(1) + Chr((tryAddr \ &H100) Mod &H100) + Chr(tryAddr Mod &H100) + Chr(1)
+                    Return request
                 Else
                     CloneDataMaxTryAddr = 1100
                 End If
             ElseIf CloneDataMaxTryAddr < 2100 Then
-                TempInt32 = 2000 + MenuData.MaxFetchInGroup(20)
-                If CloneDataMaxTryAddr <= TempInt32 Then
-                    CloneDataMaxTryAddr = TempInt32
-                    MenuData.LastFetchAddr = TempInt32
-                    TempString = Chr(1) + Chr((TempInt32 \ &H100) Mod &H100) + Chr(TempInt32 Mod &H100) + Chr(1)
-                    Return TempString
+                tryAddr = 2000 + MenuData.MaxFetchInGroup(20)
+                If CloneDataMaxTryAddr <= tryAddr Then
+                    CloneDataMaxTryAddr = tryAddr
+                    MenuData.LastFetchAddr = tryAddr
+                    request = Chr(1) + Chr((tryAddr \ &H100) Mod &H100) + Chr(tryAddr Mod &H100) + Chr(1)
+                    Return request
                 Else
                     CloneDataMaxTryAddr = 2100
                 End If
             ElseIf CloneDataMaxTryAddr < 3100 Then
-                TempInt32 = 3000 + MenuData.MaxFetchInGroup(30)
-                If CloneDataMaxTryAddr <= TempInt32 Then
-                    CloneDataMaxTryAddr = TempInt32
-                    MenuData.LastFetchAddr = TempInt32
-                    TempString = Chr(1) + Chr((TempInt32 \ &H100) Mod &H100) + Chr(TempInt32 Mod &H100) + Chr(1)
-                    Return TempString
+                tryAddr = 3000 + MenuData.MaxFetchInGroup(30)
+                If CloneDataMaxTryAddr <= tryAddr Then
+                    CloneDataMaxTryAddr = tryAddr
+                    MenuData.LastFetchAddr = tryAddr
+                    request = Chr(1) + Chr((tryAddr \ &H100) Mod &H100) + Chr(tryAddr Mod &H100) + Chr(1)
+                    Return request
                 Else
                     CloneDataMaxTryAddr = 3100
                 End If
@@ -151,20 +151,20 @@ Module PGTclonedata
     ''' "EOF". A first address of 1000h gives "$001000=...".
     ''' </summary>
     Public Sub DoTheSaveCloneData(ByVal filewrite As System.IO.StreamWriter)
-        Dim FFaddr As Int32 = CloneAddrFirst : Dim CDaddr As Int32 = 0
-        While FFaddr < CloneAddrLast
-            Dim hexstr As String = Hex(FFaddr)
+        Dim blockAddr As Int32 = CloneAddrFirst : Dim dataIndex As Int32 = 0
+        While blockAddr < CloneAddrLast
+            Dim hexstr As String = Hex(blockAddr)
             While hexstr.Length < 6
                 hexstr = "0" + hexstr
             End While
             hexstr = "$" + hexstr + "="
             For loopindex As Int32 = 1 To OVERLOADFLASHBLOCKSIZE
-                If CloneData(CDaddr) < 16 Then hexstr += "0"
-                hexstr += Hex(CloneData(CDaddr))
-                CDaddr += 1
+                If CloneData(dataIndex) < 16 Then hexstr += "0"
+                hexstr += Hex(CloneData(dataIndex))
+                dataIndex += 1
             Next
             filewrite.WriteLine(hexstr)
-            FFaddr += OVERLOADFLASHBLOCKSIZE
+            blockAddr += OVERLOADFLASHBLOCKSIZE
         End While
         filewrite.WriteLine("EOF")
     End Sub
