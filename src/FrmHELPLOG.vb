@@ -19,14 +19,14 @@ Public Class FrmHELPLOG
             ' With no empty slot in the ring, start reading at the first slot.
             If AddrValue(k) <> 0 Then k = HELPLOGstartaddr - 1
             Dim j As Integer
-            Dim Newmsg As Integer = 1
+            Dim LogIsEmpty As Integer = 1
             For j = 0 To HELPLOGactualsize - 1
                 k += 1
                 ' Wrap from the slot past the end back to HELPLOGstartaddr.
                 If k = HELPLOGstartaddr + HELPLOGactualsize Then k = HELPLOGstartaddr
                 Dim msgnum = AddrValue(k)
                 If msgnum = 0 Or j > HELPLOGactualsize Then Exit For
-                Newmsg = 0
+                LogIsEmpty = 0
                 Dim msg = GetAMessage(msgnum + 33024)
                 ' Repeat the lookup while it returns the MSG# form.
                 While msg.StartsWith("MSG#")
@@ -34,7 +34,7 @@ Public Class FrmHELPLOG
                 End While
                 LstHelpLog.Items.Add(msg)
             Next
-            If Newmsg > 0 Then LstHelpLog.Items.Add("HELPLOG IS EMPTY")
+            If LogIsEmpty > 0 Then LstHelpLog.Items.Add("HELPLOG IS EMPTY")
             ' Raise the window once without keeping it above others.
             Me.TopMost = True
             Me.TopMost = False

@@ -8,7 +8,7 @@ Public Class FrmQuickLog
     ''' </summary>
     Public ButtonChoice As String = ""
 
-    Private Sub FrmQuickLogBox_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub FrmQuickLog_Load(sender As Object, e As EventArgs) Handles Me.Load
 
         ' Zero or negative coordinates keep the default position.
         If X > 0 And Y > 0 Then Me.Location = New Point(X, Y)
@@ -37,7 +37,7 @@ Public Class FrmQuickLog
         Me.TopMost = False
     End Sub
 
-    Private Sub cmdButtonOK_Click(sender As Object, e As EventArgs) Handles cmdButtonFast.Click, cmdButtonMedium.Click, cmdButtonSlow.Click
+    Private Sub cmdButtonRate_Click(sender As Object, e As EventArgs) Handles cmdButtonFast.Click, cmdButtonMedium.Click, cmdButtonSlow.Click
 
         Dim clickedButton As Button = CType(sender, Button)
         ' The choice is the button's text, so editing "FAST", "MEDIUM" or "SLOW" changes the value
@@ -52,7 +52,7 @@ Public Class FrmQuickLog
         Me.Close()
     End Sub
 
-    Private Sub cmdButtonOK_KeyDown(sender As Object, e As KeyEventArgs) Handles cmdButtonFast.KeyDown, cmdButtonMedium.KeyDown, cmdButtonSlow.KeyDown, cmdButtonNo.KeyDown
+    Private Sub cmdButton_KeyDown(sender As Object, e As KeyEventArgs) Handles cmdButtonFast.KeyDown, cmdButtonMedium.KeyDown, cmdButtonSlow.KeyDown, cmdButtonNo.KeyDown
         If e.KeyCode = Keys.Escape Then
             ButtonChoice = ""
             Me.Close()
