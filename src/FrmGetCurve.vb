@@ -433,7 +433,7 @@ Public Class FrmGetCurve
 
             ' if this is a TARGET height, add ' (*)' to the line just created before adding it to listbox
             If index = 1 Or index = 2 Or index = 3 Or index = 4 Then
-                For nn As Integer = 1 To 30
+                For nn As Integer = 1 To MAXGETCURVESAMPLES
                     If GetCurveSampleH(index, nn) = h Then
                         height = height & " (*)"
                         Exit For
@@ -508,9 +508,9 @@ Public Class FrmGetCurve
         ' Draws the chart into a bitmap the size of the control. The parent form picks it up
         ' through ChartImageCopy.
         ChartImage = New Bitmap(Chart1.Width, Chart1.Height)
-        Dim chrgr As Graphics = Graphics.FromImage(ChartImage)
-        Chart1.Printing.PrintPaint(chrgr, New Rectangle(Point.Empty, Chart1.Size))
-        chrgr.Dispose()
+        Dim chartGraphics As Graphics = Graphics.FromImage(ChartImage)
+        Chart1.Printing.PrintPaint(chartGraphics, New Rectangle(Point.Empty, Chart1.Size))
+        chartGraphics.Dispose()
         ChartImageCopy = True       ' so parent form can see it
     End Sub
 
@@ -532,7 +532,7 @@ Public Class FrmGetCurve
             ' Heights are scanned in the outer loop, so targets are listed in height order
             ' whatever their slot order. A height held by several slots gives one line per slot,
             ' and sample heights outside 0 to 100 are never listed.
-            For n As Integer = 1 To 30
+            For n As Integer = 1 To MAXGETCURVESAMPLES
                 If GetCurveSampleH(index, n) = h Then
                     ' this height is a target height - so create line to be displayed in listbox
                     s = h.ToString & "%"

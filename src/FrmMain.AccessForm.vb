@@ -459,12 +459,12 @@ AccessFormDone:
         I = 1
         Do While I <= len
             ch = Asc(r(I - 1))
-            If ch < ButtonsPressedESC Then ch = ButtonsPressedESC
+            If ch < 32 Then ch = 32
             If ch > 127 Then
                 ch = ch - 128
                 ' Checked again after removing the high bit, because codes 128 to 159 drop below
                 ' 32.
-                If ch < ButtonsPressedESC Then ch = ButtonsPressedESC
+                If ch < 32 Then ch = 32
                 t1 = t1 & Chr(ch)
                 t2 = t2 & " "
             Else
@@ -477,12 +477,12 @@ AccessFormDone:
     End Sub
 
     Private Sub frmMain_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
-        Me.Size = New System.Drawing.Size(WindowNormalWidth, 883)
+        Me.Size = New System.Drawing.Size(WindowNormalWidth, WindowNormalHeight)
         MenuData.PGTCOMMSMODE = False
         ' GetSetting returns an empty string when nothing is stored, so only a stored value
         ' starting with "COM" enables PGTCOMMSMODE.
-        Dim XXX As String = GetSetting("EZPGT2024", "Startup", "ComPorts")
-        If XXX.StartsWith("COM") Then
+        Dim ComPorts As String = GetSetting("EZPGT2024", "Startup", "ComPorts")
+        If ComPorts.StartsWith("COM") Then
             MenuData.PGTCOMMSMODE = True
         End If
 

@@ -275,8 +275,7 @@ Partial Class FrmMain
         End If
         tempstr = tempobj(0).ToString()
         Try
-            Dim filename As String = tempstr
-            LOADreader = My.Computer.FileSystem.OpenTextFileReader(filename)
+            LOADreader = My.Computer.FileSystem.OpenTextFileReader(tempstr)
         Catch
             Exit Sub
         End Try
@@ -344,7 +343,6 @@ Partial Class FrmMain
         Dim tempstr As String
         Dim CURVEreader As StreamReader
         Dim RESULT As Integer
-        Dim filename As String
 
         tempobj = e.Data.GetData(DataFormats.FileDrop)    ' get string array of filenames
         If tempobj.Length <> 1 Then
@@ -353,8 +351,7 @@ Partial Class FrmMain
         End If
         tempstr = tempobj(0).ToString()
         Try
-            filename = tempstr
-            CURVEreader = My.Computer.FileSystem.OpenTextFileReader(filename)
+            CURVEreader = My.Computer.FileSystem.OpenTextFileReader(tempstr)
         Catch
             Exit Sub
         End Try
@@ -387,7 +384,6 @@ Partial Class FrmMain
         Dim tempobj() As Object
         Dim tempstr As String
         Dim QVreader As StreamReader
-        Dim filename As String
         Dim thisQV As String
 
         thisbutton = sender
@@ -404,8 +400,7 @@ Partial Class FrmMain
         End If
         tempstr = tempobj(0).ToString()
         Try
-            filename = tempstr
-            QVreader = My.Computer.FileSystem.OpenTextFileReader(filename)
+            QVreader = My.Computer.FileSystem.OpenTextFileReader(tempstr)
         Catch
             Exit Sub
         End Try
@@ -430,10 +425,6 @@ Partial Class FrmMain
             End If
         Loop
         QVreader.Close()
-    End Sub
-
-    Private Sub PictureBox1_Click(sender As Object, e As EventArgs)
-
     End Sub
 
     Private Sub cmdPopupMessageOK_Click(sender As Object, e As EventArgs) Handles cmdPopupMessageOK.Click

@@ -11,7 +11,7 @@ Partial Friend Class FrmMain
     ''' drains the flags other code sets.
     ''' </summary>
     Private Sub BackgroundWorkerCOMMS_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorkerCOMMS.DoWork
-        Dim messagenumber As String
+        Dim finishMessage As String
         ' Start the connection sequence only if nothing has started it yet and a device is
         ' present.
         If EZCOMMSstate = 0 And DeviceDetected Then
@@ -229,7 +229,7 @@ Partial Friend Class FrmMain
                 MyMarshalToForm("SaveTheGETCURVE", "")
             End If
 
-            Dim helpn As Integer
+            Dim helpNumber As Integer
             ' The help log moves through states 1 to 4 and stops at 5. The save condition above
             ' depends on reaching 5.
             If LOGGEDHELPstate > 0 Then
@@ -247,13 +247,13 @@ Partial Friend Class FrmMain
                         End If
                     Case 3
                         ' Walks entries 0 to HELPLOGactualsize-1. Zero entries are skipped. For
-                        ' helpn 5, message &H8105 is requested.
+                        ' helpNumber 5, message &H8105 is requested.
                         If LOGGEDHELPsubstate >= HELPLOGactualsize Then
                             LOGGEDHELPstate = 4
                         Else
-                            helpn = AddrValue(HELPLOGstartaddr + LOGGEDHELPsubstate)
-                            If helpn > 0 Then
-                                resp = GetAMessage(&H8100 + helpn)
+                            helpNumber = AddrValue(HELPLOGstartaddr + LOGGEDHELPsubstate)
+                            If helpNumber > 0 Then
+                                resp = GetAMessage(&H8100 + helpNumber)
                                 ' A reply starting "MSG#" does not advance, so the same entry is
                                 ' retried.
                                 If resp.StartsWith("MSG#") Then
@@ -273,9 +273,9 @@ Partial Friend Class FrmMain
             End If
 
             If Volatile.Read(ModelDumpState) = 1000 Then
-                messagenumber = "MODELDUMP FINISHED, COUNT=" & ModelDumpFetchCount.ToString
-                If ModelDumpSeesUnknown Then messagenumber &= vbCrLf & "WARNING: NOT ALL VALUES PROPERLY FETCHED!"
-                FrmMessagePopupText = messagenumber
+                finishMessage = "MODELDUMP FINISHED, COUNT=" & ModelDumpFetchCount.ToString
+                If ModelDumpSeesUnknown Then finishMessage &= vbCrLf & "WARNING: NOT ALL VALUES PROPERLY FETCHED!"
+                FrmMessagePopupText = finishMessage
                 RefetchMenusFlag = 0
                 ' Moving to 1001 makes the finish report appear once.
                 Volatile.Write(ModelDumpState, 1001)

@@ -190,7 +190,7 @@ Partial Class FrmMain
         Me.cmdCalibrations.Location = New System.Drawing.Point(195, 5)
         Me.cmdCalibrations.Name = "cmdCalibrations"
         Me.cmdCalibrations.Size = New System.Drawing.Size(55, 33)
-        Me.cmdCalibrations.TabIndex = ButtonsPressedESC
+        Me.cmdCalibrations.TabIndex = 32
         Me.cmdCalibrations.Text = "CALS"
         '
         'UserTreeView2

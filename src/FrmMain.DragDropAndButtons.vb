@@ -10,8 +10,8 @@ Partial Class FrmMain
     Inherits System.Windows.Forms.Form
 
     Private Sub MainTreeView_DragEnter(ByVal sender As Object, ByVal e As DragEventArgs) Handles TreeViewMainDiags.DragEnter, TreeViewMainAdj.DragEnter, TreeViewMainSetups.DragEnter, TreeViewMainCals.DragEnter, TreeViewMainDebug.DragEnter
-        Dim SourceID As TreeView = sender
-        Dim SourceName As String = SourceID.Tag
+        Dim SourceTree As TreeView = sender
+        Dim SourceName As String = SourceTree.Tag
         ' A drop onto the tree whose Tag equals DragDropSourceName is refused.
         If SourceName = DragDropSourceName Then        'eg diags to diags
             e.Effect = DragDropEffects.None
@@ -26,8 +26,8 @@ Partial Class FrmMain
         If Not e.Data.GetDataPresent("System.Windows.Forms.TreeNode", True) Then Exit Sub
 
         'Return if the node is not allowed    'from mainTreeView
-        Dim TargetID As TreeView = sender
-        Dim TargetName As String = TargetID.Tag
+        Dim TargetTree As TreeView = sender
+        Dim TargetName As String = TargetTree.Tag
         Dim DropNode As TreeNode = e.Data.GetData("System.Windows.Forms.TreeNode")
         ' Heading nodes carry text tags rather than menu numbers. They leave here, before the
         ' Int32 conversion on the next line.
@@ -35,7 +35,7 @@ Partial Class FrmMain
         Dim menunumber As Int32 = DropNode.Tag
 
         'get hover index
-        Dim LookAt As TreeNode = TargetID.GetNodeAt(TargetID.PointToClient(Cursor.Position))
+        Dim LookAt As TreeNode = TargetTree.GetNodeAt(TargetTree.PointToClient(Cursor.Position))
         ' GetNodeAt returns Nothing below the last node, so a drop on empty space appends.
         Dim hoverindex As Int32 = -1        'default to the end
         If Not LookAt Is Nothing Then hoverindex = LookAt.Index
@@ -49,13 +49,13 @@ Partial Class FrmMain
             ' The copy is inserted before the original is removed, and hoverindex was measured
             ' with the original still in place. For example, with A,B,C, dragging A onto C gives
             ' hoverindex 2: inserting gives A,B,A,C and removing the original gives B,A,C.
-            AddNodeToTree(menunumber, TargetID, hoverindex, DragDropToSameFlag)
+            AddNodeToTree(menunumber, TargetTree, hoverindex, DragDropToSameFlag)
             If DragDropToSameFlag Then DropNode.Remove()
         End If
 
         'now add all children if not expanded
         If DropNode.Nodes.Count > 0 And Not DropNode.IsExpanded Then      'else dont bother
-            AddSubNodesToTree(DropNode, TargetID, hoverindex, DragDropToSameFlag)
+            AddSubNodesToTree(DropNode, TargetTree, hoverindex, DragDropToSameFlag)
         End If
 
         'maybe save the result for note next time if drag drop into Tree1 or 2 AND blank
@@ -127,8 +127,8 @@ Partial Class FrmMain
 
     Private Sub MainTreeView_DragDrop(ByVal sender As Object, ByVal e As DragEventArgs) Handles TreeViewMainDiags.DragDrop, TreeViewMainAdj.DragDrop, TreeViewMainSetups.DragDrop, TreeViewMainCals.DragDrop, TreeViewMainDebug.DragDrop
         If Not e.Data.GetDataPresent("System.Windows.Forms.TreeNode", True) Then Exit Sub
-        Dim TargetID As TreeView = sender
-        Dim TargetName As String = TargetID.Tag
+        Dim TargetTree As TreeView = sender
+        Dim TargetName As String = TargetTree.Tag
         If TargetName = DragDropSourceName Then Exit Sub        'dragdrop to itself is not really required
         Dim dropnode As TreeNode = e.Data.GetData("System.Windows.Forms.TreeNode")
         dropnode.Remove()
@@ -509,7 +509,7 @@ Partial Class FrmMain
         End If
     End Sub
 
-    Private Sub cmdChart_Click(sender As Object, e As EventArgs) Handles cmdGetCurve.Click
+    Private Sub cmdGetCurve_Click(sender As Object, e As EventArgs) Handles cmdGetCurve.Click
         If BackgroundWorkerPopup.IsBusy Then
             BackgroundWorkerPopup.CancelAsync()
             BackgroundWorkerPopup.Dispose()
@@ -729,12 +729,12 @@ Partial Class FrmMain
             Catch
                 Exit Sub
             End Try
-            Dim S19filechar As String = SR.ReadLine
+            Dim FirstLine As String = SR.ReadLine
             ' The reader is closed before validation, so the file is not held open while flashing.
             SR.Close()
-            If S19filechar Is Nothing Then Exit Sub      'empty file
+            If FirstLine Is Nothing Then Exit Sub      'empty file
             ' Only the first line is tested, and it must start with an S0 to S3 record.
-            If S19filechar.StartsWith("S0") Or S19filechar.StartsWith("S1") Or S19filechar.StartsWith("S2") Or S19filechar.StartsWith("S3") Then
+            If FirstLine.StartsWith("S0") Or FirstLine.StartsWith("S1") Or FirstLine.StartsWith("S2") Or FirstLine.StartsWith("S3") Then
                 SaveAllExpandedTrees()
                 MenuData.PGFLASHfilename = S19fullfilename
                 MenuData.PGFLASHdragdropflag = True

@@ -602,7 +602,7 @@ Partial Friend Class FrmMain
 	''' </summary>
 	Private Sub cmdEZcalENTER_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEZcalENTER.Click
 		'PASS OFF THE ENTER BUTTON TO THE EZCAL FETCH ROUTINES
-		ButtonsPressed = ButtonsPressed Or 1
+		ButtonsPressed = ButtonsPressed Or ButtonsPressedENTER
 	End Sub
 
 	Private Sub cmdEZcalESC_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEZcalESC.Click
@@ -612,22 +612,22 @@ Partial Friend Class FrmMain
 
 	Private Sub cmdEZcalUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEZcalUp.Click
 		'PASS OFF THE UP BUTTON TO THE EZCAL FETCH ROUTINES
-		ButtonsPressed = ButtonsPressed Or 8
+		ButtonsPressed = ButtonsPressed Or ButtonsPressedUp
 	End Sub
 
 	Private Sub cmdEZcalDown_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEZcalDown.Click
 		'PASS OFF THE DOWN BUTTON TO THE EZCAL FETCH ROUTINES
-		ButtonsPressed = ButtonsPressed Or 4
+		ButtonsPressed = ButtonsPressed Or ButtonsPressedDown
 	End Sub
 
 	Private Sub cmdEZcalLeft_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEZcalLeft.Click
 		'PASS OFF THE LEFT BUTTON TO THE EZCAL FETCH ROUTINES
-		ButtonsPressed = ButtonsPressed Or 16
+		ButtonsPressed = ButtonsPressed Or ButtonsPressedLeft
 	End Sub
 
 	Private Sub cmdEZcalRight_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEZcalRight.Click
 		'PASS OFF THE RIGHT BUTTON TO THE EZCAL FETCH ROUTINES
-		ButtonsPressed = ButtonsPressed Or 2
+		ButtonsPressed = ButtonsPressed Or ButtonsPressedRight
 	End Sub
 
 	Private Sub TreeView_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TreeViewMainSetups.KeyPress, TreeViewMainDiags.KeyPress, TreeViewMainAdj.KeyPress, TreeViewMainDebug.KeyPress, TreeViewMainCals.KeyPress, UserTreeView1.KeyPress, UserTreeView2.KeyPress
@@ -706,7 +706,7 @@ Partial Friend Class FrmMain
 
 		' 46 IS THE DELETE KEY. ONLY AN UNMODIFIED DELETE REMOVES THE NODE, AND ONLY USER1 AND
 		' USER2 VIEWS ARE SAVED AFTERWARDS.
-		If e.KeyValue = 46 And e.Modifiers = Keys.None Then
+		If e.KeyValue = Keys.Delete And e.Modifiers = Keys.None Then
 			'REMEMBER: Keys.Decimal IS X NOT 46!
 			TreeX.SelectedNode.Remove()
 
@@ -724,13 +724,13 @@ Partial Friend Class FrmMain
 
 	End Sub
 
-	Private Sub TreeViewMainDebug_AfterExpand(ByVal sender As Object, ByVal e As TreeViewEventArgs) Handles TreeViewMainDebug.AfterExpand, TreeViewMainDiags.AfterExpand, TreeViewMainAdj.AfterExpand, TreeViewMainCals.AfterExpand, TreeViewMainSetups.AfterExpand
+	Private Sub TreeView_AfterExpand(ByVal sender As Object, ByVal e As TreeViewEventArgs) Handles TreeViewMainDebug.AfterExpand, TreeViewMainDiags.AfterExpand, TreeViewMainAdj.AfterExpand, TreeViewMainCals.AfterExpand, TreeViewMainSetups.AfterExpand
 		'I HAVE SPEICIFICALLY TOLD DOTNET "REMEMBER THIS BOX IS EXPANDED"
 		'SO THAT WE CAN RESURECT THE SAME EXPANSIONS WHEN WE RECLICK ON THE "OTHER" PAGE
 		ExpandedTreesHasChanged = True
 	End Sub
 
-	Private Sub TreeViewMainDebug_AfterCollapse(ByVal sender As Object, ByVal e As TreeViewEventArgs) Handles TreeViewMainDebug.AfterCollapse, TreeViewMainDiags.AfterCollapse, TreeViewMainAdj.AfterCollapse, TreeViewMainCals.AfterCollapse, TreeViewMainSetups.AfterCollapse
+	Private Sub TreeView_AfterCollapse(ByVal sender As Object, ByVal e As TreeViewEventArgs) Handles TreeViewMainDebug.AfterCollapse, TreeViewMainDiags.AfterCollapse, TreeViewMainAdj.AfterCollapse, TreeViewMainCals.AfterCollapse, TreeViewMainSetups.AfterCollapse
 		'I HAVE SPEICIFICALLY TOLD DOTNET "FORGET THIS BOX IS EXPANDED"
 		'SO THAT WE CAN RESURECT THE SAME EXPANSIONS WHEN WE RECLICK ON THE "OTHER" PAGE
 		ExpandedTreesHasChanged = True

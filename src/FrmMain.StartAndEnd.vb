@@ -15,7 +15,6 @@ Partial Friend Class FrmMain
         Dim locstring As String
         Dim command(10) As String
         Dim U As Integer
-        Dim thisfont As New System.Drawing.Font("Arial", 5)
 
         winposx = -1
         winposy = -1
@@ -127,13 +126,13 @@ Partial Friend Class FrmMain
             Next
         End If
 
-        ' BitMask(n) = 2^(n-1); bit 6 is the ESC flag, &H20 = 32.
+        ' BitMask(n) = 2^(n-1).
         BitMask(1) = 1
         BitMask(2) = 2
         BitMask(3) = 4
         BitMask(4) = 8
         BitMask(5) = 16
-        BitMask(6) = ButtonsPressedESC
+        BitMask(6) = 32
         BitMask(7) = 64
         BitMask(8) = 128
 

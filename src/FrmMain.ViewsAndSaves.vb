@@ -165,7 +165,7 @@ Partial Friend Class FrmMain
             ' CInt throws on a non-numeric Tag, so every non-heading node must carry a menu
             ' number. Only 1..2000 is refreshed.
             treenum = CInt(t.Tag)
-            If (treenum > 0 And treenum <= 2000) Then  'UPPED 09/12/22
+            If (treenum > 0 And treenum <= MaximumMenus) Then  'UPPED 09/12/22
                 treestring = UpdateThisMenuValue(CInt(t.Tag), 0)
                 ' An empty result leaves the old text in place.
                 If treestring <> "" Then
@@ -375,7 +375,7 @@ Partial Friend Class FrmMain
 
             'AS PER UPDATELCDDISPLAY
             'standard menu items first
-            For A = 0 To 8
+            For A = 0 To MENUSECTIONSCOUNT
                 If (MenuSectionStart(A) > 0 And MenuSectionEnd(A) >= 0) Then
                     SAVEfileVariable.WriteLine("")
                     SAVEfileVariable.WriteLine("[" + MenuSections(A) + "]")
@@ -520,8 +520,6 @@ Partial Friend Class FrmMain
 
         ' Save special triggers removed to commslogic.vb - run on every commscycle
 
-SaveEnds:
-
         SAVEfileVariable.Close()
 
         EZcalComms.DEBUGWRITETOFILE("SAVEENDS!", "")
@@ -561,10 +559,10 @@ SaveEnds:
             filewrite.WriteLine("[EZcalProDATA]")
             ' Model and customer are written only when they are in 0..10098, so a negative or
             ' unset value leaves the line out.
-            If (AddrModel >= 0 And AddrModel < 10099) Then
+            If (AddrModel >= 0 And AddrModel < MaxAddresses) Then
                 filewrite.WriteLine("MODEL=" + AddrModel.ToString)
             End If
-            If (AddrCustomer >= 0 And AddrCustomer < 10099) Then
+            If (AddrCustomer >= 0 And AddrCustomer < MaxAddresses) Then
                 filewrite.WriteLine("CUST=" + AddrCustomer.ToString)
             End If
             A = 0

@@ -267,8 +267,8 @@ Module PGTquickview
         Dim itemcount As Integer
         Dim msgnum As Integer
         Dim addr As Integer
-        Dim clause As Integer
-        Dim alreadysaw As Boolean
+        Dim slot As Integer
+        Dim isNewAddress As Boolean
         Dim quantity As Integer
 
         ' Set up array of item addresses to be fetched. FetchManyItems() is expressed in menu indexes
@@ -287,9 +287,9 @@ Module PGTquickview
         FetchManyIndexString = ""
         ' Only top-level nodes are read. A Tag whose Val is 0 or beyond HighestMenuNumber is
         ' ignored.
-        For Each produktnode As TreeNode In usertree.Nodes
-            If produktnode.Tag IsNot Nothing Then
-                msgnum = Val(produktnode.Tag)
+        For Each itemNode As TreeNode In usertree.Nodes
+            If itemNode.Tag IsNot Nothing Then
+                msgnum = Val(itemNode.Tag)
                 If (msgnum > 0) And (msgnum <= HighestMenuNumber) Then
                     If Not FetchManyIndexString = "" Then FetchManyIndexString &= ","
                     itemnumber += 1
@@ -314,13 +314,12 @@ Module PGTquickview
                             If Not FetchManyBadAddresses = "" Then FetchManyBadAddresses &= ","
                             FetchManyBadAddresses &= MenuItems(msgnum).ItemName
                         Else
-                            ' alreadysaw is True when the address is not yet in the list. Empty
-                            ' slots hold -1 and never match.
-                            alreadysaw = True
-                            For clause = 1 To MaxFetchMany
-                                If FetchManyAddrs(clause) = addr Then alreadysaw = False
-                            Next clause
-                            If alreadysaw Then
+                            ' Empty slots hold -1 and never match.
+                            isNewAddress = True
+                            For slot = 1 To MaxFetchMany
+                                If FetchManyAddrs(slot) = addr Then isNewAddress = False
+                            Next slot
+                            If isNewAddress Then
                                 FetchManyAddressCount += 1
                                 ' The count keeps rising past MaxFetchMany, but only the first 100
                                 ' addresses are stored.
@@ -334,11 +333,11 @@ Module PGTquickview
                         ' For example, AddrLen 3 adds address 553. This address is not
                         ' range-checked.
                         addr = 550 + MenuItems(msgnum).AddrLen
-                        alreadysaw = True
-                        For clause = 1 To MaxFetchMany
-                            If FetchManyAddrs(clause) = addr Then alreadysaw = False
-                        Next clause
-                        If alreadysaw Then
+                        isNewAddress = True
+                        For slot = 1 To MaxFetchMany
+                            If FetchManyAddrs(slot) = addr Then isNewAddress = False
+                        Next slot
+                        If isNewAddress Then
                             FetchManyAddressCount += 1
                             If FetchManyAddressCount <= MaxFetchMany Then
                                 FetchManyAddrs(FetchManyAddressCount) = addr
@@ -347,7 +346,7 @@ Module PGTquickview
                     End If
                 End If
             End If
-        Next produktnode
+        Next itemNode
     End Sub
     ''' <summary>
     ''' Writes the CSV header and starts the log clock. Returns 999 when there is no machine code.
@@ -439,10 +438,10 @@ Module PGTquickview
                 If QuickLogDelayBetween > 0 Then QUICKLOGfilewrite.Flush()
             End If
             ' all done until the timer times out
-            Dim microsecondssincestart As Long = FrmMain.ElapsedTimer.ElapsedMilliseconds - QuickLogElapsedTimer
+            Dim millisecondsSinceStart As Long = FrmMain.ElapsedTimer.ElapsedMilliseconds - QuickLogElapsedTimer
             ' The delay is compared against ElapsedMilliseconds, so QuickLogDelayBetween is in
             ' milliseconds. A delay of 0 restarts at once.
-            If (microsecondssincestart >= QuickLogDelayBetween) Or (QuickLogDelayBetween = 0) Then
+            If (millisecondsSinceStart >= QuickLogDelayBetween) Or (QuickLogDelayBetween = 0) Then
                 ' timer times out to begin another fetchquicklogitems sequence
                 QuickLogTimeToFetch = FrmMain.ElapsedTimer.ElapsedMilliseconds - QuickLogElapsedTimer
                 QuickLogElapsedTimer = FrmMain.ElapsedTimer.ElapsedMilliseconds
@@ -483,41 +482,41 @@ Module PGTquickview
     ''' of the n-th address in that request, and it is stored in AddrValue with AddrUpdated set.
     ''' </summary>
     Public Sub ProcessQuicklogReply(reply As String)
-        Dim commandvalueslist(64) As Byte
-        Dim data1(64) As Byte
+        Dim requestBytes(64) As Byte
+        Dim replyBytes(64) As Byte
         Dim count As Integer
 
         ' Unfilled request pairs stay &HFF &HFF, which forms address 65535. The range check below
         ' rejects it, so short requests leave the rest of AddrValue untouched.
         For count = 0 To 64
-            commandvalueslist(count) = &HFF
-            data1(count) = 0
+            requestBytes(count) = &HFF
+            replyBytes(count) = 0
         Next
         If MostRecentTransmitted.StartsWith(Chr(8)) And reply.StartsWith(Chr(8)) Then
-            Dim commandvaluesIndex As Integer
+            Dim requestIndex As Integer
             Dim addr As Integer
-            Dim data1index As Integer
+            Dim replyIndex As Integer
             ' The final two characters of each string are not copied.
             For count = 1 To MostRecentTransmitted.Length - 2
-                commandvalueslist(count - 1) = Asc(MostRecentTransmitted(count - 1))
+                requestBytes(count - 1) = Asc(MostRecentTransmitted(count - 1))
             Next
             For count = 1 To reply.Length - 2
-                data1(count - 1) = Asc(reply(count - 1))
+                replyBytes(count - 1) = Asc(reply(count - 1))
             Next
-            commandvaluesIndex = 1
-            data1index = 1
+            requestIndex = 1
+            replyIndex = 1
             ' Pairs start after the leading Chr(8); this loop reads 31 pairs, from positions 1 to
             ' 62.
-            Do Until commandvaluesIndex >= (32 * 2) - 1
-                addr = commandvalueslist(commandvaluesIndex + 0) * 256 +
-                       commandvalueslist(commandvaluesIndex + 1)
+            Do Until requestIndex >= (32 * 2) - 1
+                addr = requestBytes(requestIndex + 0) * 256 +
+                       requestBytes(requestIndex + 1)
                 ' Only addresses below 10099 are stored.
-                If addr < (500 * 20) + 99 Then
-                    AddrValue(addr) = data1(data1index)
+                If addr < MaxAddresses Then
+                    AddrValue(addr) = replyBytes(replyIndex)
                     AddrUpdated(addr) = True
                 End If
-                commandvaluesIndex += 2
-                data1index += 1
+                requestIndex += 2
+                replyIndex += 1
             Loop
         Else
             ' a reply with something other than the original command.
@@ -591,21 +590,21 @@ Module PGTquickview
         Dim vidx As Integer
         Dim vlist As String()
         Dim v1 As String
-        Dim savediv1 As String = InitialQuickView1
-        Dim savediv2 As String = InitialQuickView2
+        Dim savedView1 As String = InitialQuickView1
+        Dim savedView2 As String = InitialQuickView2
         Dim matchfound As Boolean
         Dim quickviewnumbers As String
         Dim possibleindex As Integer
         Dim lowrange As Integer
         Dim hirange As Integer
-        ' This reread overwrites both public lists, which is why savediv1 and savediv2 were kept.
+        ' This reread overwrites both public lists, which is why savedView1 and savedView2 were kept.
         FetchQuickViewFiles(DataFilePath, False)
 
         ' If the file's list 1 differs from the saved copy, list 1 is not relocated.
-        If (InitialQuickView1 <> "") And (InitialQuickView1 <> savediv1) Then
+        If (InitialQuickView1 <> "") And (InitialQuickView1 <> savedView1) Then
             If Debugger.IsAttached Then Stop
         Else
-            InitialQuickView1 = savediv1
+            InitialQuickView1 = savedView1
             If InitialQuickView1 <> "" Then
                 vlist = InitialQuickView1.Split(",".ToCharArray)
                 index = 1
@@ -651,7 +650,7 @@ Module PGTquickview
         End If
 
         ' If the file's list 2 differs from the saved copy, list 2 is not relocated.
-        If (InitialQuickView2 <> "") And (InitialQuickView2 <> savediv2) Then Exit Sub Else InitialQuickView2 = savediv2
+        If (InitialQuickView2 <> "") And (InitialQuickView2 <> savedView2) Then Exit Sub Else InitialQuickView2 = savedView2
         If InitialQuickView2 <> "" Then
             vlist = InitialQuickView2.Split(",".ToCharArray)
             index = 1
