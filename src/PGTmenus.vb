@@ -50,13 +50,13 @@ Module PGTmenus
 
         DebugSNtrick = True
 
-        For TempWrd = 1 To 65535
-            MenuMessages(TempWrd) = ""
-            MenuMessagesNew(TempWrd) = False
+        For index = 1 To MaximumMessages
+            MenuMessages(index) = ""
+            MenuMessagesNew(index) = False
         Next
 
-        For TempWrd = 1 To 2000
-            MenuActive(TempWrd) = False
+        For index = 1 To MaximumMenus
+            MenuActive(index) = False
         Next
 
         FetchMissingMessage = 0
@@ -139,7 +139,7 @@ Module PGTmenus
 
                 Else
                     'WE CAN'T GO BACK ANY FARTHER. RETURN NO REQUEST AT THIS TIME
-                    MenuFetchState = MaximumNesting
+                    MenuFetchState = 10
                     Return ""
                 End If
             End While
@@ -162,50 +162,50 @@ Module PGTmenus
                 'FETCH STATE IS AT ZERO NESTING (TOP LEVEL TREE)
                 'SAVE ALL NAMED HEADINGS
 
-                Dim tempstr As String = MenuMessages(FetchMenu(Nesting).BottomMessageIndex)
+                Dim headingName As String = MenuMessages(FetchMenu(Nesting).BottomMessageIndex)
                 TopLevelMenuName = ""
                 Dim HelpCategoryFlag As Boolean = False
                 ActiveTreeFlag = False
 
-                If tempstr = "ADJUSTMENTS" Then
-                    TopLevelMenuName = tempstr
+                If headingName = "ADJUSTMENTS" Then
+                    TopLevelMenuName = headingName
                     ActiveTree = FrmMain.TreeViewMainAdj
                     ActiveTreeFlag = True
                 End If
 
-                If tempstr = "DIAGNOSTICS" Then
-                    TopLevelMenuName = tempstr
+                If headingName = "DIAGNOSTICS" Then
+                    TopLevelMenuName = headingName
                     ActiveTree = FrmMain.TreeViewMainDiags
                     ActiveTreeFlag = True
                 End If
 
-                If tempstr = "SETUPS" Then
-                    TopLevelMenuName = tempstr
+                If headingName = "SETUPS" Then
+                    TopLevelMenuName = headingName
                     ActiveTree = FrmMain.TreeViewMainSetups
                     ActiveTreeFlag = True
                 End If
 
-                If tempstr = "CALIBRATIONS" Then
-                    TopLevelMenuName = tempstr
+                If headingName = "CALIBRATIONS" Then
+                    TopLevelMenuName = headingName
                     ActiveTree = FrmMain.TreeViewMainCals
                     ActiveTreeFlag = True
                 End If
 
-                If tempstr = "DEBUG" Then
-                    TopLevelMenuName = tempstr
+                If headingName = "DEBUG" Then
+                    TopLevelMenuName = headingName
                     ActiveTree = FrmMain.TreeViewMainDebug
                     ActiveTreeFlag = True
                 End If
 
-                If tempstr = "HELP:PRESS ENTER" Then
+                If headingName = "HELP:PRESS ENTER" Then
                     TopLevelMenuName = "HELP"
                 End If
 
-                If tempstr = "SERIAL NUMBER" Then
-                    TopLevelMenuName = tempstr
+                If headingName = "SERIAL NUMBER" Then
+                    TopLevelMenuName = headingName
                 End If
 
-                If tempstr = "ACCESS LEVEL" Then
+                If headingName = "ACCESS LEVEL" Then
                     HelpCategoryFlag = True
                 End If
 
@@ -276,7 +276,7 @@ Module PGTmenus
             MenuFetchState = 1     'GO BACK TO THE START OF THE FETCH LOOP
         End If
 
-        If MenuFetchState = MaximumNesting Then
+        If MenuFetchState = 10 Then
             If MenuNumber > 0 Then MenuNumber -= 1
             If MenuNumber < 0 Then System.Diagnostics.Debugger.Break()  'SHOULD NEVER HAPPEN
 
@@ -342,7 +342,7 @@ Module PGTmenus
             'SOME APPLICATIONS DO NOT FETCH SN IMMEDIATELY - ADD A DEFAULT SN TO ALLOW A DISPLAY BEFORE A FETCH OF THE ACTUAL SN
             If DebugSNtrick Then
                 DebugSNtrick = False    'INSERT A TEMP STANDIN SERIAL NUMBER
-                TheWholeFileString = TheWholeFileString & """S/N"",""" & " " & """,0,33,0,0,1000,4," & 2000.ToString() & ",0" & vbCrLf
+                TheWholeFileString = TheWholeFileString & """S/N"",""" & " " & """,0,33,0,0,1000,4," & MaximumMenus.ToString() & ",0" & vbCrLf
 
             End If
 
@@ -430,7 +430,7 @@ Module PGTmenus
 
         'WRITE ALL CHANGED MESSAGES
 
-        For ind = 1 To 65535
+        For ind = 1 To MaximumMessages
             If MenuMessagesNew(ind) = True And MenuMessages(ind) <> "" Then
                 menufile.WriteLine("""" & ind.ToString() & """,""" & MenuMessages(ind) & """")
                 MenuMessagesNew(ind) = False
@@ -471,51 +471,51 @@ Module PGTmenus
     End Function
 
     Public Function SetupProcessReplyFromController(reply As String) As Integer
-        Dim ind3(31) As Integer
+        Dim replyBytes(31) As Integer
         Dim index As Integer
         Dim rxlength As Integer
         Dim messagenumber As Integer
 
         rxlength = reply.Length
-        For index = 1 To Math.Min(rxlength, ind3.Length)
-            ind3(index - 1) = Asc(reply(index - 1))
+        For index = 1 To Math.Min(rxlength, replyBytes.Length)
+            replyBytes(index - 1) = Asc(reply(index - 1))
         Next
 
         If MenuFetchState = 1 Then
             'MENU ITEMS REQUESTED BY PC - RECEIVED FROM CONTROLLER
-            If MenuNumber > 2000 Then
+            If MenuNumber > MaximumMenus Then
                 menufile.WriteLine("[MENUFAIL]")
                 menufile.WriteLine("TOO MANY MENUS!")
                 menufile.Close()
                 Return -1002
 
-            ElseIf ind3(0) = &H1F And ind3(1) >= &H15 Then
+            ElseIf replyBytes(0) = &H1F And replyBytes(1) >= &H15 Then
                 'VALID MENU ITEM RECEIVED        
                 MenuActive(MenuNumber) = True
                 If MenuNumber > HighestMenuNumber Then HighestMenuNumber = MenuNumber
-                FetchMenu(Nesting).TopMessageIndex = ind3(2) * 256 + ind3(3)
-                FetchMenu(Nesting).BottomMessageIndex = ind3(4) * 256 + ind3(5)
-                FetchMenu(Nesting).SpecialCode = ind3(6)
-                FetchMenu(Nesting).DisplayCode = ind3(7)
-                If ind3(8) > 0 Then
-                    FetchMenu(Nesting).UnitsCode = Chr(ind3(8))
+                FetchMenu(Nesting).TopMessageIndex = replyBytes(2) * 256 + replyBytes(3)
+                FetchMenu(Nesting).BottomMessageIndex = replyBytes(4) * 256 + replyBytes(5)
+                FetchMenu(Nesting).SpecialCode = replyBytes(6)
+                FetchMenu(Nesting).DisplayCode = replyBytes(7)
+                If replyBytes(8) > 0 Then
+                    FetchMenu(Nesting).UnitsCode = Chr(replyBytes(8))
                 Else
                     FetchMenu(Nesting).UnitsCode = " "
                 End If
-                FetchMenu(Nesting).ChangeCode = ind3(10)
-                FetchMenu(Nesting).LookupPrefix = ind3(11)
-                FetchMenu(Nesting).SelectLeft = ind3(12) * 256 + ind3(13)
-                FetchMenu(Nesting).SelectRight = ind3(14) * 256 + ind3(15)
-                FetchMenu(Nesting).SelectEsc = ind3(16) * 256 + ind3(17)
-                FetchMenu(Nesting).SelectEnter = ind3(18) * 256 + ind3(19)
-                FetchMenu(Nesting).AddrStart = ind3(20) * 256 + ind3(21)
+                FetchMenu(Nesting).ChangeCode = replyBytes(10)
+                FetchMenu(Nesting).LookupPrefix = replyBytes(11)
+                FetchMenu(Nesting).SelectLeft = replyBytes(12) * 256 + replyBytes(13)
+                FetchMenu(Nesting).SelectRight = replyBytes(14) * 256 + replyBytes(15)
+                FetchMenu(Nesting).SelectEsc = replyBytes(16) * 256 + replyBytes(17)
+                FetchMenu(Nesting).SelectEnter = replyBytes(18) * 256 + replyBytes(19)
+                FetchMenu(Nesting).AddrStart = replyBytes(20) * 256 + replyBytes(21)
                 If FetchMenu(Nesting).AddrStart = 65535 Then FetchMenu(Nesting).AddrStart = -1
-                FetchMenu(Nesting).AddrLen = ind3(22)
+                FetchMenu(Nesting).AddrLen = replyBytes(22)
                 MenuFetchState += 1
 
-            ElseIf ind3(0) = &H9F Then
+            ElseIf replyBytes(0) = &H9F Then
                 'SPECIAL CODE INDICATING CONTROLLER IS DONE SENDING
-                MenuFetchState = MaximumNesting
+                MenuFetchState = 10
 
             Else
                 'UNKNOWN FAILURE RESPONSE - IGNORE FOR NOW!
@@ -523,16 +523,16 @@ Module PGTmenus
             End If
         End If
 
-        If ind3(0) = &H20 And Asc(MostRecentTransmitted(0)) = &H20 Then
+        If replyBytes(0) = &H20 And Asc(MostRecentTransmitted(0)) = &H20 Then
             'MESSAGE REPLY (0x20)
             'GET MESSAGE CODE NUMBER
             messagenumber = Asc(MostRecentTransmitted(1)) * 256 + Asc(MostRecentTransmitted(2))
-            If messagenumber < 65535 Then
+            If messagenumber < MaximumMessages Then
                 'ADD MESSAGE TO ARRAY
                 MenuMessages(messagenumber) = ""
 
-                For index = 1 To Math.Min(ind3(1), ind3.GetUpperBound(0) - 1)
-                    MenuMessages(messagenumber) &= Chr(ind3(index + 1))
+                For index = 1 To Math.Min(replyBytes(1), replyBytes.GetUpperBound(0) - 1)
+                    MenuMessages(messagenumber) &= Chr(replyBytes(index + 1))
                 Next
 
             Else
@@ -588,7 +588,7 @@ Module PGTmenus
                         ln = ln.Substring(10)
                         MenuReader.Close()
                         HighestMenuNumber = Val(ln)
-                        If HighestMenuNumber = 0 Or HighestMenuNumber > 2000 Then Return 112
+                        If HighestMenuNumber = 0 Or HighestMenuNumber > MaximumMenus Then Return 112
                         EZCOMMSmessagetodisplay = "FILE MENUCOUNT=" & HighestMenuNumber.ToString()
                         Return 0
                     End If
@@ -620,27 +620,27 @@ Module PGTmenus
         Dim helpcategoryflag As Boolean
         Dim helpmessageflag As Boolean
         Dim minmaxsectionflag As Boolean
-        Dim tempaddrval As Integer
-        Dim tempdatum As Integer
+        Dim minMaxValue As Integer
+        Dim minMaxAddr As Integer
         Dim GrabHelpPageTopic As Boolean = True
 
         Dim success As Integer
 
         'MENU SECTION LIST MUST HAVE THE EXPECTED SIZE
-        If Not MenuSections.GetUpperBound(0) = 8 Then
+        If Not MenuSections.GetUpperBound(0) = MENUSECTIONSCOUNT Then
             Return 100
         End If
 
         'SEVERAL INITIALIZATIONS NECESSARY IF A NEW FILE WAS SELECTED DURING ONE PROGRAM RUN
 
         'CLEAR ALL ADDRESS VALUES
-        For ind = 0 To 10099
+        For ind = 0 To MaxAddresses
             AddrValue(ind) = -1
             AddrUpdated(ind) = False
         Next
 
         'RESET MAX/MIN POLL ADDRESS ARRAY
-        For ind = 0 To 100
+        For ind = 0 To MaxGroups
             MinFetchInGroup(ind) = 999
             MaxFetchInGroup(ind) = 0
             OriginalMaxFetchInGroup(ind) = 0
@@ -668,19 +668,19 @@ Module PGTmenus
         MenuLineNumber = 0        'first line
 
         'HERE, WE ARE LOADING THE MenuItems/Menu Tree FROM FILE, FROM SCRATCH
-        For ind = 1 To 2000
+        For ind = 1 To MaximumMenus
             MenuActive(ind) = False
             MenuItems(ind).AddrStart = -1
             MenuItems(ind).AddrLen = 0
             MenuItems(ind).ItemName = ""
         Next
 
-        For ind = 0 To 8
+        For ind = 0 To MENUSECTIONSCOUNT
             MenuSectionStart(ind) = -1
             MenuSectionEnd(ind) = -1
         Next
 
-        For ind = 0 To 10099
+        For ind = 0 To MaxAddresses
             AddrIsAdjustable(ind) = False
         Next
 
@@ -840,10 +840,10 @@ Module PGTmenus
                     'IF MINMAXDECIMALS THEN PROCESS THE VALUES
                     If minmaxsectionflag Then
                         If parsecount = 1 Then
-                            tempdatum = Val(parse(0))
-                            tempaddrval = Val(parse(1))
-                            If tempdatum > 0 And tempdatum < 10099 And tempaddrval >= 0 And tempaddrval < 256 Then
-                                AddrValue(tempdatum) = tempaddrval
+                            minMaxAddr = Val(parse(0))
+                            minMaxValue = Val(parse(1))
+                            If minMaxAddr > 0 And minMaxAddr < MaxAddresses And minMaxValue >= 0 And minMaxValue < 256 Then
+                                AddrValue(minMaxAddr) = minMaxValue
                             End If
                         End If
                     End If
@@ -979,7 +979,7 @@ Module PGTmenus
         End If
 
         If MenuSectionStart(thissection) < 0 Then
-            If Not menuitemnumber >= 2000 Then
+            If Not menuitemnumber >= MaximumMenus Then
                 MenuSectionStart(thissection) = menuitemnumber
             End If
         End If
@@ -1025,7 +1025,7 @@ Module PGTmenus
 
         'IF THIS IS AN ADJUSTABLE ITEM, MARK ITS ADDRESSES AS ADJUSTABLE
         If MenuItems(menuitemnumber).IsAdjustable Then
-            If MenuItems(menuitemnumber).AddrStart >= 0 And MenuItems(menuitemnumber).AddrStart < 10099 And MenuItems(menuitemnumber).AddrLen > 0 Then
+            If MenuItems(menuitemnumber).AddrStart >= 0 And MenuItems(menuitemnumber).AddrStart < MaxAddresses And MenuItems(menuitemnumber).AddrLen > 0 Then
                 For ind0 = MenuItems(menuitemnumber).AddrStart To (MenuItems(menuitemnumber).AddrStart + MenuItems(menuitemnumber).AddrLen - 1)
                     AddrIsAdjustable(ind0) = True
 
@@ -1091,7 +1091,7 @@ Module PGTmenus
 
         messageindex = Val(parse(0))
 
-        If messageindex < 1 Or messageindex > 65535 Then
+        If messageindex < 1 Or messageindex > MaximumMessages Then
             Return 114
 
         End If
@@ -1230,7 +1230,7 @@ Module PGTmenus
         End If
 
         'STORE ORIGINAL FETCHING AMOUNT FOR CLONE FETCHES AND DUMPS
-        For ind = 0 To 100
+        For ind = 0 To MaxGroups
             OriginalMaxFetchInGroup(ind) = MaxFetchInGroup(ind)
         Next
 
@@ -1279,7 +1279,7 @@ Module PGTmenus
             'STATE 0 INDICATES START OF A NEW GROUP
 
             If FetchState = 0 Then
-                If FetchGroup > 100 Then
+                If FetchGroup > MaxGroups Then
                     'If here, all fetch groups have been fetched and updated
 
                     NewEZCOMMSstate = EZCOMMSstate + 1
@@ -1308,7 +1308,7 @@ Module PGTmenus
             If FetchState = 1 Then
                 startaddr = FetchGroup * 100
                 lenaddr = MaxFetchInGroup(FetchGroup)
-                If lenaddr > 50 Then lenaddr = 50
+                If lenaddr > MAXFETCHONEREAD Then lenaddr = MAXFETCHONEREAD
                 DataString = Chr(1) & Chr(startaddr \ 256) & Chr(startaddr Mod 256) & Chr(lenaddr)
                 LastFetchAddr = startaddr
                 DEBUGWRITETOFILE("INITIALFETCHTX " & startaddr.ToString() & "/" & lenaddr.ToString(), "")
@@ -1369,25 +1369,25 @@ Module PGTmenus
             Exit Sub
         End If
 
-        For ind = 0 To 100
+        For ind = 0 To MaxGroups
             MinFetchInGroup(ind) = 999
             MaxFetchInGroup(ind) = 0
         Next ind
 
         FetchCurrent = False
 
-        Dim tempfetchall As Boolean = System.Threading.Volatile.Read(FetchAllChangeable)
+        Dim fetchAll As Boolean = System.Threading.Volatile.Read(FetchAllChangeable)
 
         'ALWAYS FULL FETCH AT FULL COMMS SPEED SETTINGS
         If CommsSpeed = "NORMAL/FULL" Or CommsSpeed = "SLOW/FULL" Then
-            tempfetchall = True
+            fetchAll = True
             FetchAllChangeablePending = False
             FetchAllChangeable = False
             System.Threading.Volatile.Write(FetchAllChangeableDone, True)
         End If
 
-        If tempfetchall Then
-            For ind = 0 To 100
+        If fetchAll Then
+            For ind = 0 To MaxGroups
                 If ind = 0 Or ind = 1 Or ind = 2 Or ind = 3 Or ind = 4 Or ind = 11 Or ind = 20 Or ind = 21 _
                         Or ind = 22 Or ind = 23 Or ind = 24 Or ind = 30 Or ind = 31 Or ind = 32 _
                         Or ind = 33 Or ind = 34 Or ind = 35 Or ind = 36 Or ind = 37 Or ind = 38 _
@@ -1434,12 +1434,12 @@ Module PGTmenus
         FetchElapsedTimer = FrmMain.ElapsedTimer.ElapsedMilliseconds        'TIMER STAMP
 
         'RESET ALL "VISIBLEITEM FLAGS"
-        For ind = 1 To 2000
+        For ind = 1 To MaximumMenus
             MenuItems(ind).Visible = False
         Next
 
 
-        If tempfetchall Then
+        If fetchAll Then
             FetchAllChangeable = False
             FetchAllChangeablePending = True
         End If
@@ -1492,7 +1492,7 @@ Module PGTmenus
             'START OF A NEW GROUP
             'FIGURE OUT WHERE TO GO NEXT
 
-            If FetchGroup > 100 Then
+            If FetchGroup > MaxGroups Then
                 If FetchCurrent = True And CurrentFetchCount > 0 Then
                     FetchCurrent = False
                     LastFetchAddr = 550
@@ -1531,7 +1531,7 @@ Module PGTmenus
             Else
                 'This is not the end of the fetchgroup. There is still more to fetch
                 lenaddr = MaxFetchInGroup(FetchGroup) - startaddr 'Go as far as we can in one message
-                If lenaddr > 50 Then lenaddr = 50
+                If lenaddr > MAXFETCHONEREAD Then lenaddr = MAXFETCHONEREAD
                 If lenaddr <= 0 Then
                     'This is a safety in case we got here with an invalid startaddr (zero length to fetch)
                     FetchGroup += 1
@@ -1550,11 +1550,11 @@ Module PGTmenus
 
         'SEE IF WE ARE STILL MISSING MESSAGES
 
-        If FetchMissingMessage < 65535 Then
+        If FetchMissingMessage < MaximumMessages Then
             While MenuMessages(FetchMissingMessage) <> ""
 
                 FetchMissingMessage += 1
-                If FetchMissingMessage >= 65535 Then Return ""
+                If FetchMissingMessage >= MaximumMessages Then Return ""
                 'Skip ahead to the next empty message
 
                 If FetchMissingMessage > 3 Then
@@ -1579,7 +1579,7 @@ Module PGTmenus
             End While
 
             'HELP MESSAGES ARE REQUESTED AS A SERIES
-            If FetchMissingMessage < 65535 Then
+            If FetchMissingMessage < MaximumMessages Then
                 If FetchMissingMessage > 33024 And FetchMissingMessage < 33280 Then
                     DEBUGWRITETOFILE("ONGOINGFETCHHELP#" & FetchMissingMessage.ToString(), "")
                     Return Chr(4) & Chr(FetchMissingMessage Mod 256)
@@ -1605,7 +1605,7 @@ Module PGTmenus
 
         'PREPARE FLAGS FOR NEW FETCH SESSION
 
-        For ind = 0 To 10099
+        For ind = 0 To MaxAddresses
             AddrUpdated(ind) = False
         Next
 
@@ -1613,27 +1613,27 @@ Module PGTmenus
 
     'PROCESS DATA RECEIVED FROM CONTROLLER
     Function ProcessDataFetch(ByVal reply As String) As Integer
-        Dim ind3(64) As Byte
+        Dim replyBytes(64) As Byte
         Dim index As Integer
         Dim groupindex As Integer
         Dim groupposition As Integer
         Dim rxlength As Integer
 
         rxlength = reply.Length
-        For index = 1 To Math.Min(rxlength, ind3.Length)
-            ind3(index - 1) = Asc(reply(index - 1))
+        For index = 1 To Math.Min(rxlength, replyBytes.Length)
+            replyBytes(index - 1) = Asc(reply(index - 1))
         Next
 
         'SPECIAL CASE PROCESSING FOR QUICKLOG READS
 
-        If QuickLogFetchState <> 0 And ind3(0) = 8 Then
+        If QuickLogFetchState <> 0 And replyBytes(0) = 8 Then
             ProcessQuicklogReply(reply)
             Return 0
         End If
 
         'PROCESS REPLY FOR READS FROM THE CONTROLLER REALTIME DATA ARRAYS
 
-        If ind3(0) = 1 And ind3(1) = 1 Then
+        If replyBytes(0) = 1 And replyBytes(1) = 1 Then
 
             'WHILE FINDING THE MAXIMUM ADDRESSES FOR CLONING, GROW THE GROUP SIZE WHEN A SINGLE-BYTE READ SUCCEEDS
 
@@ -1649,39 +1649,39 @@ Module PGTmenus
 
         End If
 
-        If ind3(0) = 1 And ind3(1) > 0 Then
+        If replyBytes(0) = 1 And replyBytes(1) > 0 Then
 
             If LastFetchAddr = 550 Then
-                If PGTDUMPDEBUGflag Then DEBUGWRITETOFILE("FETCHCURRENTRX " & LastFetchAddr.ToString() & "/" & ind3(1).ToString(), "")
+                If PGTDUMPDEBUGflag Then DEBUGWRITETOFILE("FETCHCURRENTRX " & LastFetchAddr.ToString() & "/" & replyBytes(1).ToString(), "")
             Else
-                If PGTDUMPDEBUGflag Then DEBUGWRITETOFILE("FETCHRX " & LastFetchAddr.ToString() & "/" & ind3(1).ToString(), "")
+                If PGTDUMPDEBUGflag Then DEBUGWRITETOFILE("FETCHRX " & LastFetchAddr.ToString() & "/" & replyBytes(1).ToString(), "")
             End If
 
             If FirstRunFetchHappening Then
 
             End If
 
-            For index = 1 To Math.Min(ind3(1), ind3.GetUpperBound(0) - 1)
+            For index = 1 To Math.Min(replyBytes(1), replyBytes.GetUpperBound(0) - 1)
                 groupposition = LastFetchAddr + index - 1
                 If groupposition < 0 Or groupposition > AddrValue.GetUpperBound(0) Then Exit For
                 groupindex = groupposition \ 100
-                If Not AddrValue(groupposition) = ind3(index + 1) Then
+                If Not AddrValue(groupposition) = replyBytes(index + 1) Then
                     'If here, we can see if it is a MINMAX decimals item that has changed
                     If MinMaxSectionFound Then
                         For Each x In {1, 2, 4, 21, 22, 24, 31, 32, 34, 36, 37, 39}
                             If groupindex = x Then
                                 MinMaxSectionIsDifferent = True
                                 MinMaxSectionDifferenceCount += 1
-                                If MinMaxSectionDifferenceCount < MaximumNesting Then
-                                    MinMaxSectionDifferenceDescription = MinMaxSectionDifferenceDescription & "DIFF@" & groupposition.ToString() & "(" & AddrValue(groupposition).ToString() & "/" & ind3(index + 1).ToString() & ") "
-                                ElseIf MinMaxSectionDifferenceCount = MaximumNesting Then
+                                If MinMaxSectionDifferenceCount < 10 Then
+                                    MinMaxSectionDifferenceDescription = MinMaxSectionDifferenceDescription & "DIFF@" & groupposition.ToString() & "(" & AddrValue(groupposition).ToString() & "/" & replyBytes(index + 1).ToString() & ") "
+                                ElseIf MinMaxSectionDifferenceCount = 10 Then
                                     MinMaxSectionDifferenceDescription &= "..."
                                 End If
-                                DEBUGWRITETOFILE("MINMAXDIFF@" & groupposition.ToString() & ", WAS " & AddrValue(groupposition).ToString() & " NOW " & ind3(index + 1).ToString(), "")
+                                DEBUGWRITETOFILE("MINMAXDIFF@" & groupposition.ToString() & ", WAS " & AddrValue(groupposition).ToString() & " NOW " & replyBytes(index + 1).ToString(), "")
                             End If
                         Next
                     End If
-                    AddrValue(groupposition) = ind3(index + 1)
+                    AddrValue(groupposition) = replyBytes(index + 1)
                     AddrUpdated(groupposition) = True
                 End If
             Next
@@ -1710,22 +1710,22 @@ Module PGTmenus
     End Function
 
     Function ProcessHELPLOG(ByVal reply As String) As Integer
-        Dim ind3(64) As Byte
+        Dim replyBytes(64) As Byte
         Dim index As Integer
         Dim rxlength As Integer
 
         'PROCESS REPLY FOR HELPLOG READS
 
         rxlength = reply.Length
-        For index = 1 To Math.Min(rxlength, ind3.Length)
-            ind3(index - 1) = Asc(reply(index - 1))
+        For index = 1 To Math.Min(rxlength, replyBytes.Length)
+            replyBytes(index - 1) = Asc(reply(index - 1))
         Next
 
-        If ind3(0) = 1 And ind3(1) = HELPLOGactualsize Then
-            For index = 1 To Math.Min(ind3(1), ind3.GetUpperBound(0) - 1)
+        If replyBytes(0) = 1 And replyBytes(1) = HELPLOGactualsize Then
+            For index = 1 To Math.Min(replyBytes(1), replyBytes.GetUpperBound(0) - 1)
                 If HELPLOGstartaddr + index - 1 < 0 Or HELPLOGstartaddr + index - 1 > AddrValue.GetUpperBound(0) Then Exit For
-                If Not AddrValue(HELPLOGstartaddr + index - 1) = ind3(index + 1) Then
-                    AddrValue(HELPLOGstartaddr + index - 1) = ind3(index + 1)
+                If Not AddrValue(HELPLOGstartaddr + index - 1) = replyBytes(index + 1) Then
+                    AddrValue(HELPLOGstartaddr + index - 1) = replyBytes(index + 1)
                     AddrUpdated(HELPLOGstartaddr + index - 1) = True
                 End If
             Next
@@ -1737,7 +1737,7 @@ Module PGTmenus
     'OTHERWISE REQUEST A NEW MESSAGE READ AND RETURN A PLACEHOLDER
     Function GetAMessage(ByVal index As Integer) As String
 
-        If index < 65535 Then
+        If index < MaximumMessages Then
             If Not MenuMessages(index) = "" Then
                 Return MenuMessages(index)
             Else
@@ -1769,7 +1769,7 @@ Module PGTmenus
         'Store msg into the array of messages
         'Set a flag indicating the message was updated
 
-        If index < 65535 Then
+        If index < MaximumMessages Then
             MenuMessages(index) = msg
             MenuMessagesNew(index) = True
 
@@ -1831,7 +1831,7 @@ Module PGTmenus
         Dim tempString As String
         Dim tempindex As Integer = -1
 
-        If index < 1 Or index > 2000 Then
+        If index < 1 Or index > MaximumMenus Then
             Return "????BAD INDEX#" & index.ToString()
         End If
 
@@ -1869,7 +1869,7 @@ Module PGTmenus
         End If
 
         If addr < 0 Then Return ""
-        If addr > 10099 Then Return ""
+        If addr > MaxAddresses Then Return ""
         If length = 0 Then Return ""
 
         If length > 8 Then
@@ -2486,9 +2486,9 @@ Module PGTmenus
             End While
             Result = Microsoft.VisualBasic.Left(Result, Result.Length - numofdp) & "." & Microsoft.VisualBasic.Right(Result, numofdp)
         ElseIf decimals = 7 Then
-            Dim mv2 As Double = Val(Result)
-            mv2 /= 16       'scaled by 16 because of 1/16 resolution
-            Result = Format(mv2, "0.00")
+            Dim sixteenths As Double = Val(Result)
+            sixteenths /= 16       'scaled by 16 because of 1/16 resolution
+            Result = Format(sixteenths, "0.00")
         End If
     End Sub
 
