@@ -13,7 +13,7 @@ Module PGTchangevalue
     ''' AdjustmentState rejects the request.
     ''' </summary>
     Public Sub ChangeThisMenuValue(ByVal index As Int32)
-        Dim scalex As Int32
+        Dim scaleFactor As Int32
         If MenuData.AdjustmentState <> "" Then
             MsgBox("FINISH CHANGING ONE THING FIRST!", MsgBoxStyle.Exclamation)
             Exit Sub
@@ -32,10 +32,8 @@ Module PGTchangevalue
         Dim displaycode As Int32 = MenuData.MenuItems(index).DisplayCode
         Dim specialcode As Int32 = MenuData.MenuItems(index).SpecialCode
         Dim flasharray As Boolean = False
-        Dim modelspecial As Boolean = False
-        Dim devicespecial As Boolean = False
         Dim initialvalue, lowvalue, highvalue As Int64
-        Dim decimals, loopindex, decipow, convert, lengthtoshow As Int32
+        Dim decimals, loopindex, bitValue, convert, lengthtoshow As Int32
 
         Dim flashhex As Boolean = False
 
@@ -83,9 +81,7 @@ Module PGTchangevalue
             MenuData.FrmMessagePopupText = strname & " (ADDR=" & addr.ToString & "/" & addrlen.ToString & ") CANNOT BE CHANGED"
             Exit Sub
         End If
-        If MenuData.AddrModel = addr Then modelspecial = True
         If displaycode >= 21 And displaycode <= 30 Then flasharray = True
-        If MenuData.AddrCustomer = addr Then devicespecial = True
         ' These address blocks take raw limits with no decimals: 0 to 255 for one byte, 0 to 65535
         ' for two.
         If (addr >= 500 And addr <= 599) Or (addr >= 600 And addr <= 699) Or (addr >= 800 And addr <= 899) Or (addr >= 1300 And addr <= 1399) Or (addr >= 1900 And addr <= 1999) Then
@@ -134,13 +130,13 @@ Module PGTchangevalue
                 If (displaycode >= 1 And displaycode <= 8 Or displaycode >= 41 And displaycode <= 48) And FirstPress = 0 Then
                     If loopindex > 40 Then loopindex -= 40
                     loopindex -= 1
-                    decipow = 1
+                    bitValue = 1
                     While loopindex > 0
-                        decipow *= 2
+                        bitValue *= 2
                         loopindex -= 1
                     End While
                     convert = initialvalue   'temp value storage
-                    convert = convert Xor decipow
+                    convert = convert Xor bitValue
                     EZcalComms.NeedToChangeValueAddr = addr
                     EZcalComms.NeedToChangeValueLength = 1
                     EZcalComms.NeedToChangeValueValue = convert
@@ -187,8 +183,8 @@ Module PGTchangevalue
         If displaycode = 56 Then ' MM/CM/M LONG
             initialvalue = initialvalue * 25 : lowvalue = lowvalue * 25 : highvalue = highvalue * 25
         End If
-        ' scalex is 2 when decimals has bit 2 set and 0 otherwise. With 0, no scaling is done.
-        If displaycode = 70 Then scalex = decimals \ 4 : scalex *= 2 : If scalex > 0 Then initialvalue *= scalex : lowvalue *= scalex : highvalue *= scalex
+        ' scaleFactor is 2 when decimals has bit 2 set and 0 otherwise. With 0, no scaling is done.
+        If displaycode = 70 Then scaleFactor = decimals \ 4 : scaleFactor *= 2 : If scaleFactor > 0 Then initialvalue *= scaleFactor : lowvalue *= scaleFactor : highvalue *= scaleFactor
         decimals = decimals And 3 'decimals = 4 means hex entry with leading zeroes
 
         If flashhex Then
@@ -246,7 +242,7 @@ Module PGTchangevalue
         MenuData.AdjustmentValueMin = lowvalue
         MenuData.AdjustmentValueMax = highvalue
         MenuData.AdjustmentValueDecimals = decimals
-        MenuData.AdjustmentScaleTrick = scalex
+        MenuData.AdjustmentScaleTrick = scaleFactor
         MenuData.AdjustmentChangeDebugMessage = addr.ToString & "/" & addrlen.ToString
         Exit Sub
 ' Reached only when IsMenuChangeOK returns 1.

@@ -30,8 +30,8 @@ Module PGTmodeldump
     Private StuckModelUpRepeat As Integer
     Private StuckModelDownRepeat As Integer
     Public Function HandleModelDumpBegin() As String
-        Dim MenuIndex As Integer
-        Dim StringTail As String
+        Dim Index As Integer
+        Dim NextChar As String
         '
         If ModelDumpState < 0 Then
             ModelDumpCommandString = FrmDebug.txtDATA.Text
@@ -43,15 +43,15 @@ Module PGTmodeldump
             OutputLineVehicle = 0
             OutputLineModel = 0
             LastOutputLine = 0
-            For MenuIndex = 0 To OutputLines.GetUpperBound(0)
-                OutputLines(MenuIndex) = ""
-            Next MenuIndex
+            For Index = 0 To OutputLines.GetUpperBound(0)
+                OutputLines(Index) = ""
+            Next Index
             ModelDumpSeesUnknown = False
         End If
         '
-        For MenuIndex = 0 To ModelDumpSelects.GetUpperBound(0)
-            ModelDumpSelects(MenuIndex) = False
-        Next MenuIndex
+        For Index = 0 To ModelDumpSelects.GetUpperBound(0)
+            ModelDumpSelects(Index) = False
+        Next Index
         ModelDumpSelectIndex = 0
         LastWrittenModel = 0
         StuckModelState = 0
@@ -59,23 +59,23 @@ Module PGTmodeldump
         StuckModelUpRepeat = 0
         StuckModelDownRepeat = 0
         '
-        If (MenuData.AddrModel < 0) Or (MenuData.AddrModel >= 10099) Or (MenuData.MachineCode = "") Then
+        If (MenuData.AddrModel < 0) Or (MenuData.AddrModel >= MaxAddresses) Or (MenuData.MachineCode = "") Then
             ModelDumpState = 2006
             Return "FAULT"
         End If
         '
         FrmDebug.cmdTXRX.BackColor = Drawing.Color.Green
         '
-        Dim KodeWord As Integer
+        Dim ParsedNumber As Integer
         Dim ModelCount As Integer
         Dim ModelBeg As Integer
         Dim ModelEnd As Integer
         Dim ModelVS As String
         Dim ModelWasSet As Boolean
         Dim tmpS As String
-        Dim WHICHtoSTART As Integer
+        Dim FirstModel As Integer
         '
-        KodeWord = -1
+        ParsedNumber = -1
         ModelBeg = -1
         ModelEnd = -1
         ModelVS = ""
@@ -86,118 +86,118 @@ Module PGTmodeldump
             '
             Do While ModelDumpCommandString <> ""
                 '
-                StringTail = ModelDumpCommandString.Substring(0, 1).ToUpper
+                NextChar = ModelDumpCommandString.Substring(0, 1).ToUpper
                 ModelDumpCommandString = ModelDumpCommandString.Substring(1)
                 '
-                If (StringTail = "V") Or (StringTail = "S") Then
+                If (NextChar = "V") Or (NextChar = "S") Then
                     ' A V or S after models have been selected is pushed back and parsing stops,
                     ' so the selected batch is dumped first. The vehicle or standard change is
                     ' parsed when HandleModelDumpOngoing runs out of selections and calls back in.
                     If ModelWasSet Then
-                        ModelDumpCommandString = StringTail & ModelDumpCommandString
+                        ModelDumpCommandString = NextChar & ModelDumpCommandString
                         Exit Do
                     End If
-                    ModelVS = StringTail
-                ElseIf (StringTail >= "0") And (StringTail <= "9") Then
-                    If KodeWord = -1 Then
-                        KodeWord = 0
+                    ModelVS = NextChar
+                ElseIf (NextChar >= "0") And (NextChar <= "9") Then
+                    If ParsedNumber = -1 Then
+                        ParsedNumber = 0
                     End If
                     ' Asc minus 48 gives the digit value: "4" then "2" gives 42.
-                    KodeWord = KodeWord * 10 + (Asc(StringTail) - 48)
-                ElseIf (StringTail = "-") And (tmpS = "") Then
-                    tmpS = StringTail
-                    ModelBeg = KodeWord
-                    KodeWord = -1
-                ElseIf (StringTail = ",") Or (StringTail = "M") Then
+                    ParsedNumber = ParsedNumber * 10 + (Asc(NextChar) - 48)
+                ElseIf (NextChar = "-") And (tmpS = "") Then
+                    tmpS = NextChar
+                    ModelBeg = ParsedNumber
+                    ParsedNumber = -1
+                ElseIf (NextChar = ",") Or (NextChar = "M") Then
                     If tmpS = "-" Then
-                        ModelEnd = KodeWord
+                        ModelEnd = ParsedNumber
                         ' A range needs its start below its end and its end below 100. "5-5", or a
                         ' range after V or S, ends with code 2010.
                         If (ModelBeg >= 0) And (ModelEnd > ModelBeg) And (ModelEnd < 100) And (ModelVS = "") Then
-                            For MenuIndex = ModelBeg To ModelEnd
-                                ModelDumpSelects(MenuIndex) = True
+                            For Index = ModelBeg To ModelEnd
+                                ModelDumpSelects(Index) = True
                                 ModelWasSet = True
-                            Next MenuIndex
+                            Next Index
                         Else
                             EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP INVALID MODEL RANGE #" & ModelBeg.ToString & " TO " & ModelEnd.ToString
                             ModelDumpState = 2010
                             Return "FAULT"
                         End If
                     Else
-                        If (KodeWord >= 0) And (KodeWord < 100) Then
+                        If (ParsedNumber >= 0) And (ParsedNumber < 100) Then
                             If ModelVS <> "" Then
                                 If ModelWasSet Then
                                     EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP INVALID VEHICLE# CHANGE AFTER MODELS!"
                                 Else
                                     If ModelVS = "V" Then
-                                        If (MenuData.AddrCustomer < 0) Or (MenuData.AddrCustomer >= 10099) Then
+                                        If (MenuData.AddrCustomer < 0) Or (MenuData.AddrCustomer >= MaxAddresses) Then
                                             EZcalComms.EZCOMMSmessagetodisplay = "NO VEHICLE#!"
                                             ModelDumpState = 2007
                                             Return "FAULT"
                                         Else
-                                            EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP CHANGING TO VEHICLE#" & KodeWord.ToString
+                                            EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP CHANGING TO VEHICLE#" & ParsedNumber.ToString
                                             ' The write for the vehicle number is returned at
                                             ' once. The rest of the command stays in
                                             ' ModelDumpCommandString for the next call. Selections
                                             ' were cleared above, so HandleModelDumpOngoing finds
                                             ' none and re-enters here.
-                                            Return Chr(2) & Chr(MenuData.AddrCustomer \ 256) & Chr(MenuData.AddrCustomer Mod 256) & Chr(1) & Chr(KodeWord)
+                                            Return Chr(2) & Chr(MenuData.AddrCustomer \ 256) & Chr(MenuData.AddrCustomer Mod 256) & Chr(1) & Chr(ParsedNumber)
                                         End If
                                     ElseIf ModelVS = "S" Then
-                                        If (MenuData.AddrStandard < 0) Or (MenuData.AddrStandard >= 10099) Then
+                                        If (MenuData.AddrStandard < 0) Or (MenuData.AddrStandard >= MaxAddresses) Then
                                             EZcalComms.EZCOMMSmessagetodisplay = "NO STANDARD#!"
                                             ModelDumpState = 2008
                                             Return "FAULT"
                                         Else
-                                            EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP CHANGING TO STANDARD#" & KodeWord.ToString
-                                            Return Chr(2) & Chr(MenuData.AddrStandard \ 256) & Chr(MenuData.AddrStandard Mod 256) & Chr(1) & Chr(KodeWord)
+                                            EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP CHANGING TO STANDARD#" & ParsedNumber.ToString
+                                            Return Chr(2) & Chr(MenuData.AddrStandard \ 256) & Chr(MenuData.AddrStandard Mod 256) & Chr(1) & Chr(ParsedNumber)
                                         End If
                                     End If
                                 End If
                             Else
-                                ModelDumpSelects(KodeWord) = True
+                                ModelDumpSelects(ParsedNumber) = True
                                 ModelWasSet = True
                             End If
                         End If
                     End If
-                    KodeWord = -1
+                    ParsedNumber = -1
                     tmpS = ""
                     ModelVS = ""
                 Else
-                    EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP FAILED TO PARSE """ & StringTail & """"
+                    EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP FAILED TO PARSE """ & NextChar & """"
                     ModelDumpState = 2011
                     Return "FAULT"
                 End If
                 '
             Loop
             '
-            If KodeWord >= 0 Then
+            If ParsedNumber >= 0 Then
                 If ModelVS <> "" Then
                     EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP INVALID VEHICLE# CHANGE AT END!"
                 Else
                     If tmpS = "-" Then
-                        ModelEnd = KodeWord
+                        ModelEnd = ParsedNumber
                         If (ModelBeg >= 0) And (ModelEnd > ModelBeg) And (ModelEnd < 100) And (ModelVS = "") Then
-                            For MenuIndex = ModelBeg To ModelEnd
-                                ModelDumpSelects(MenuIndex) = True
+                            For Index = ModelBeg To ModelEnd
+                                ModelDumpSelects(Index) = True
                                 ModelWasSet = False
-                            Next MenuIndex
+                            Next Index
                         Else
                             EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP INVALID MODEL RANGE #" & ModelBeg.ToString & " TO " & ModelEnd.ToString
                             ModelDumpState = 2010
                             Return "FAULT"
                         End If
                     Else
-                        If (KodeWord >= 0) And (KodeWord < 100) Then
-                            ModelDumpSelects(KodeWord) = True
+                        If (ParsedNumber >= 0) And (ParsedNumber < 100) Then
+                            ModelDumpSelects(ParsedNumber) = True
                             ModelWasSet = False
                         Else
-                            EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP INVALID MODEL#" & KodeWord.ToString
+                            EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP INVALID MODEL#" & ParsedNumber.ToString
                             ModelDumpState = 2009
                             Return "FAULT"
                         End If
                     End If
-                    KodeWord = -1
+                    ParsedNumber = -1
                     tmpS = ""
                 End If
             End If
@@ -205,19 +205,19 @@ Module PGTmodeldump
         '
         tmpS = ""
         ModelCount = 0
-        WHICHtoSTART = 999
-        For MenuIndex = 0 To 100
-            If ModelDumpSelects(MenuIndex) Then
+        FirstModel = 999
+        For Index = 0 To 100
+            If ModelDumpSelects(Index) Then
                 If tmpS <> "" Then
                     tmpS = tmpS & ","
                 End If
-                tmpS = tmpS & MenuIndex.ToString
+                tmpS = tmpS & Index.ToString
                 ModelCount = ModelCount + 1
-                If WHICHtoSTART > MenuIndex Then
-                    WHICHtoSTART = MenuIndex
+                If FirstModel > Index Then
+                    FirstModel = Index
                 End If
             End If
-        Next MenuIndex
+        Next Index
         '
         If ModelCount > 0 Then
             EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP COUNT=" & ModelCount.ToString & " (" & tmpS & ")"
@@ -229,13 +229,13 @@ Module PGTmodeldump
             '
             ' Set Model to first one
             '
-            If WHICHtoSTART > 0 Then
-                EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP SETTING MODEL#=" & WHICHtoSTART.ToString
+            If FirstModel > 0 Then
+                EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP SETTING MODEL#=" & FirstModel.ToString
                 ' This writes one below the first selected model, not the model itself. The
                 ' read-back then finds it low, and state 5 steps up by one. Example: selection
                 ' "3,7" writes 2, reads 2, writes 3, reads 3, then fetches. Model 0 is written
                 ' directly.
-                Return Chr(2) & Chr(MenuData.AddrModel \ 256) & Chr(MenuData.AddrModel Mod 256) & Chr(1) & Chr(WHICHtoSTART - 1)
+                Return Chr(2) & Chr(MenuData.AddrModel \ 256) & Chr(MenuData.AddrModel Mod 256) & Chr(1) & Chr(FirstModel - 1)
             Else
                 EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP SETTING MODEL#=0"
                 Return Chr(2) & Chr(MenuData.AddrModel \ 256) & Chr(MenuData.AddrModel Mod 256) & Chr(1) & Chr(0)
@@ -256,7 +256,7 @@ Module PGTmodeldump
     '
     Public Sub HandleModelDumpOngoing()
         '
-        Dim MenuIndex As Integer
+        Dim ModelRead As Integer
         Dim ModelDesired As Integer
         Dim MessageStr As String
         '
@@ -291,14 +291,14 @@ Module PGTmodeldump
         '
         MessageStr = ""
         ModelDesired = ModelDumpSelectIndex
-        MenuIndex = -1
+        ModelRead = -1
         ' Only a reply to a read of the model address gives a reading. After a write or any other
-        ' exchange, MenuIndex stays -1. A reply starting with 129 to that read ends with 2001, and
+        ' exchange, ModelRead stays -1. A reply starting with 129 to that read ends with 2001, and
         ' one starting with 130 to a write ends with 2002.
         If Not (EZcalComms.lastDEBUGmessagetx Is Nothing) And Not (EZcalComms.lastDEBUGmessagerx Is Nothing) Then
             If EZcalComms.lastDEBUGmessagetx.StartsWith(Chr(1) & Chr(MenuData.AddrModel \ 256) & Chr(MenuData.AddrModel Mod 256) & Chr(1)) Then
                 If EZcalComms.lastDEBUGmessagerx.StartsWith(Chr(1) & Chr(1)) Then
-                    MenuIndex = Asc(EZcalComms.lastDEBUGmessagerx.Substring(2, 1))
+                    ModelRead = Asc(EZcalComms.lastDEBUGmessagerx.Substring(2, 1))
                 ElseIf EZcalComms.lastDEBUGmessagerx.StartsWith(Chr(129)) Then
                     ModelDumpState = 2001
                 End If
@@ -311,19 +311,19 @@ Module PGTmodeldump
             End If
         End If
         '
-        If MenuIndex >= 0 Then
-            If MenuIndex = StuckModelPrevious Then
-                If MenuIndex = ModelDesired Then
-                    EZcalComms.EZCOMMSmessagetodisplay = ">MODELGOTTARGET " & MenuIndex.ToString & " AT MODELDUMP" & ModelDumpState.ToString
+        If ModelRead >= 0 Then
+            If ModelRead = StuckModelPrevious Then
+                If ModelRead = ModelDesired Then
+                    EZcalComms.EZCOMMSmessagetodisplay = ">MODELGOTTARGET " & ModelRead.ToString & " AT MODELDUMP" & ModelDumpState.ToString
                 Else
                     StuckModelState = StuckModelState + 1
-                    EZcalComms.EZCOMMSmessagetodisplay = ">MODELDUMPSTUCK? MODEL=" & MenuIndex.ToString & " (TARGET=" & ModelDesired.ToString & ")"
+                    EZcalComms.EZCOMMSmessagetodisplay = ">MODELDUMPSTUCK? MODEL=" & ModelRead.ToString & " (TARGET=" & ModelDesired.ToString & ")"
                     If StuckModelState > 10 Then
                         ModelDumpState = 2005
                     End If
                 End If
             Else
-                StuckModelPrevious = MenuIndex
+                StuckModelPrevious = ModelRead
                 StuckModelState = 0
             End If
         End If
@@ -335,10 +335,10 @@ Module PGTmodeldump
         Select Case ModelDumpState
             Case 1
                 EZcalComms.EZCOMMSmessagetodisplay = ">MODELDUMP1 TARGET=" & ModelDesired.ToString
-                If MenuIndex >= 0 Then
-                    If MenuIndex = ModelDesired Then
+                If ModelRead >= 0 Then
+                    If ModelRead = ModelDesired Then
                         ModelDumpState = 11
-                    ElseIf MenuIndex > ModelDesired Then
+                    ElseIf ModelRead > ModelDesired Then
                         ModelDumpState = 2
                     Else
                         ModelDumpState = 5
@@ -351,10 +351,10 @@ Module PGTmodeldump
             ' target is 5, so it writes 7, 6 and 5 with a read between each, then goes to state
             ' 11.
             Case 2 ' Goes down from too high.
-                EZcalComms.EZCOMMSmessagetodisplay = ">MODELDUMP2 GO-DOWN-FROM=" & MenuIndex.ToString
+                EZcalComms.EZCOMMSmessagetodisplay = ">MODELDUMP2 GO-DOWN-FROM=" & ModelRead.ToString
                 StuckModelDownRepeat = StuckModelDownRepeat + 1
                 FrmDebug.cmdTXRX.BackColor = Drawing.Color.Yellow
-                LastWrittenModel = MenuIndex - 1
+                LastWrittenModel = ModelRead - 1
                 EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP SETTING MODEL#=" & LastWrittenModel.ToString
                 MessageStr = Chr(2) & Chr(MenuData.AddrModel \ 256) & Chr(MenuData.AddrModel Mod 256) & Chr(1) & Chr(LastWrittenModel)
                 ModelDumpState = ModelDumpState + 1
@@ -362,19 +362,19 @@ Module PGTmodeldump
                 MessageStr = Chr(1) & Chr(MenuData.AddrModel \ 256) & Chr(MenuData.AddrModel Mod 256) & Chr(1)
                 ModelDumpState = ModelDumpState + 1
             Case 4 ' What did we get
-                EZcalComms.EZCOMMSmessagetodisplay = ">MODELDUMP4 GOT=" & MenuIndex.ToString
-                If MenuIndex = ModelDesired Then
+                EZcalComms.EZCOMMSmessagetodisplay = ">MODELDUMP4 GOT=" & ModelRead.ToString
+                If ModelRead = ModelDesired Then
                     ModelDumpState = 11
-                ElseIf MenuIndex > ModelDesired Then
+                ElseIf ModelRead > ModelDesired Then
                     ModelDumpState = 2
                 Else
                     ModelDumpState = 5
                 End If
             Case 5 ' Goes up from too low.
-                EZcalComms.EZCOMMSmessagetodisplay = ">MODELDUMP5 GO-UP-FROM=" & MenuIndex.ToString
+                EZcalComms.EZCOMMSmessagetodisplay = ">MODELDUMP5 GO-UP-FROM=" & ModelRead.ToString
                 StuckModelUpRepeat = StuckModelUpRepeat + 1
                 FrmDebug.cmdTXRX.BackColor = Drawing.Color.Yellow
-                LastWrittenModel = MenuIndex + 1
+                LastWrittenModel = ModelRead + 1
                 EZcalComms.EZCOMMSmessagetodisplay = "MODELDUMP SETTING MODEL#=" & LastWrittenModel.ToString
                 MessageStr = Chr(2) & Chr(MenuData.AddrModel \ 256) & Chr(MenuData.AddrModel Mod 256) & Chr(1) & Chr(LastWrittenModel)
                 ModelDumpState = ModelDumpState + 1
@@ -382,10 +382,10 @@ Module PGTmodeldump
                 MessageStr = Chr(1) & Chr(MenuData.AddrModel \ 256) & Chr(MenuData.AddrModel Mod 256) & Chr(1)
                 ModelDumpState = ModelDumpState + 1
             Case 7 ' What did we get
-                EZcalComms.EZCOMMSmessagetodisplay = ">MODELDUMP7 GOT=" & MenuIndex.ToString
-                If MenuIndex = ModelDesired Then
+                EZcalComms.EZCOMMSmessagetodisplay = ">MODELDUMP7 GOT=" & ModelRead.ToString
+                If ModelRead = ModelDesired Then
                     ModelDumpState = 11
-                ElseIf MenuIndex < ModelDesired Then
+                ElseIf ModelRead < ModelDesired Then
                     ModelDumpState = 5
                 Else
                     ModelDumpState = 2
@@ -422,7 +422,7 @@ Module PGTmodeldump
                 End If
         End Select
         '
-        Dim MsgL As String
+        Dim FailMessage As String
         If ModelDumpState = 1000 Or ModelDumpState = 1001 Then ' Done
             FrmDebug.cmdTXRX.BackColor = Drawing.Color.Green
             ' The form text holds the whole command, because ModelDumpCommandString has been
@@ -447,9 +447,9 @@ Module PGTmodeldump
                 GiantText = GiantText & "MODEL?" & vbCrLf
             End If
             GiantText = GiantText & vbCrLf
-            For MenuIndex = 1 To LastOutputLine
-                If MenuIndex <> OutputLineVehicle And MenuIndex <> OutputLineModel Then
-                    GiantText = GiantText & OutputLines(MenuIndex) & vbCrLf
+            For ModelRead = 1 To LastOutputLine
+                If ModelRead <> OutputLineVehicle And ModelRead <> OutputLineModel Then
+                    GiantText = GiantText & OutputLines(ModelRead) & vbCrLf
                 End If
             Next
             ' Clipboard calls need an STA thread, so this sub has to run on the UI thread.
@@ -460,17 +460,17 @@ Module PGTmodeldump
             '
         ElseIf ModelDumpState > 2000 Then
             FrmDebug.cmdTXRX.BackColor = Drawing.Color.Red
-            MsgL = "MODELDUMP FAILED (CODE=" & ModelDumpState.ToString & ")"
+            FailMessage = "MODELDUMP FAILED (CODE=" & ModelDumpState.ToString & ")"
             If ModelDumpState = 2005 Then
-                MsgL = MsgL & " MODEL IS STUCK AT " & MenuIndex.ToString
+                FailMessage = FailMessage & " MODEL IS STUCK AT " & ModelRead.ToString
             End If
             If ModelDumpState = 2015 Then
-                MsgL = MsgL & " MODEL CAN'T GET TO " & ModelDesired.ToString
+                FailMessage = FailMessage & " MODEL CAN'T GET TO " & ModelDesired.ToString
             End If
             If (ModelDumpState = 2003) Or (ModelDumpState = 2004) Then
-                MsgL = MsgL & " WROTE " & LastWrittenModel.ToString & ", WANT " & ModelDesired.ToString & ", GOT " & MenuIndex.ToString
+                FailMessage = FailMessage & " WROTE " & LastWrittenModel.ToString & ", WANT " & ModelDesired.ToString & ", GOT " & ModelRead.ToString
             End If
-            EZcalComms.EZCOMMSmessagetodisplay = MsgL
+            EZcalComms.EZCOMMSmessagetodisplay = FailMessage
             '
         Else
             ' Any state that set no request falls back to a model read. So every call except the
@@ -493,7 +493,6 @@ Module PGTmodeldump
     ''' </summary>
     Private Function WriteThisModelData() As Boolean
         '
-        Dim RequiredAccessLevel As Integer
         Dim MessageStr As String
         '
         If WriteThisModelState = 0 Then
@@ -539,44 +538,42 @@ Module PGTmodeldump
             OutputLines(LastOutputLine) = ""
             LastOutputLine = LastOutputLine + 1
             OutputLines(LastOutputLine) = "[ADJUSTMENTS]"
-            If True Then
-                If WriteThisModelIndex < MenuData.MenuSectionStart(1) Then
-                    WriteThisModelIndex = MenuData.MenuSectionStart(1)
-                End If
-                Do While WriteThisModelIndex <= MenuData.MenuSectionEnd(1)
-                    LastOutputLine = LastOutputLine + 1
-                    MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 102)
-                    MessageStr = MessageStr.Trim
-                    ' An item with empty 102 text gets no row and does not advance the row count.
-                    If MessageStr = "" Then
-                        LastOutputLine = LastOutputLine - 1 ' not even a line
-                    Else
-                        ' Rows are reused for every model. LastOutputLine restarts at 0 for each
-                        ' model, so the first model fills the row header: access level, the 102
-                        ' text, then the 203 and 303 results. Each later model only appends its
-                        ' 103 value as a new column. This holds only while every model yields the
-                        ' same non-empty 102 texts in the same order; otherwise values land in the
-                        ' wrong rows.
-                        If OutputLines(LastOutputLine) = "" Then
-                            ' The access level written is read from RequiredAccessLevelMostRecent
-                            ' straight after IsMenuChangeOK, so keep the two calls together.
-                            RequiredAccessLevel = PGTchangevalue.IsMenuChangeOK(MenuData.MenuItems(WriteThisModelIndex).SpecialCode)
-                            OutputLines(LastOutputLine) = PGTchangevalue.RequiredAccessLevelMostRecent.ToString
-                            MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 102)
-                            MessageStr = MessageStr.Trim
-                            OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""" & MessageStr & """"
-                            MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 203)
-                            OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""" & MessageStr & """"
-                            MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 303)
-                            OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""" & MessageStr & """"
-                        End If
-                        MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 103)
+            If WriteThisModelIndex < MenuData.MenuSectionStart(1) Then
+                WriteThisModelIndex = MenuData.MenuSectionStart(1)
+            End If
+            Do While WriteThisModelIndex <= MenuData.MenuSectionEnd(1)
+                LastOutputLine = LastOutputLine + 1
+                MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 102)
+                MessageStr = MessageStr.Trim
+                ' An item with empty 102 text gets no row and does not advance the row count.
+                If MessageStr = "" Then
+                    LastOutputLine = LastOutputLine - 1 ' not even a line
+                Else
+                    ' Rows are reused for every model. LastOutputLine restarts at 0 for each
+                    ' model, so the first model fills the row header: access level, the 102
+                    ' text, then the 203 and 303 results. Each later model only appends its
+                    ' 103 value as a new column. This holds only while every model yields the
+                    ' same non-empty 102 texts in the same order; otherwise values land in the
+                    ' wrong rows.
+                    If OutputLines(LastOutputLine) = "" Then
+                        ' The access level written is read from RequiredAccessLevelMostRecent
+                        ' straight after IsMenuChangeOK, so keep the two calls together.
+                        PGTchangevalue.IsMenuChangeOK(MenuData.MenuItems(WriteThisModelIndex).SpecialCode)
+                        OutputLines(LastOutputLine) = PGTchangevalue.RequiredAccessLevelMostRecent.ToString
+                        MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 102)
                         MessageStr = MessageStr.Trim
                         OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""" & MessageStr & """"
+                        MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 203)
+                        OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""" & MessageStr & """"
+                        MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 303)
+                        OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""" & MessageStr & """"
                     End If
-                    WriteThisModelIndex = WriteThisModelIndex + 1
-                Loop
-            End If
+                    MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 103)
+                    MessageStr = MessageStr.Trim
+                    OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""" & MessageStr & """"
+                End If
+                WriteThisModelIndex = WriteThisModelIndex + 1
+            Loop
             WriteThisModelState = 4
             WriteThisModelIndex = 0
         End If
@@ -586,46 +583,44 @@ Module PGTmodeldump
             OutputLines(LastOutputLine) = ""
             LastOutputLine = LastOutputLine + 1
             OutputLines(LastOutputLine) = "[SETUPS]"
-            If True Then
-                If WriteThisModelIndex < MenuData.MenuSectionStart(3) Then
-                    WriteThisModelIndex = MenuData.MenuSectionStart(3)
-                End If
-                Do While WriteThisModelIndex <= MenuData.MenuSectionEnd(3)
-                    LastOutputLine = LastOutputLine + 1
-                    MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 102)
-                    MessageStr = MessageStr.Trim
-                    If MessageStr = "" Then
-                        LastOutputLine = LastOutputLine - 1 ' not even a line
-                    Else
-                        ' The setup section reuses rows the same way as the adjustment section.
-                        ' The model and vehicle rows get their own headers, so the model row ends
-                        ' up as a line of model numbers heading each value column.
-                        If OutputLines(LastOutputLine) = "" Then
-                            If MenuData.MenuItems(WriteThisModelIndex).AddrStart = MenuData.AddrModel Then
-                                OutputLineModel = LastOutputLine
-                                OutputLines(LastOutputLine) = "ACCESSLEVEL,!MODEL"
-                                OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""MIN"",""MAX"""
-                            ElseIf MenuData.MenuItems(WriteThisModelIndex).AddrStart = MenuData.AddrCustomer Then
-                                OutputLineVehicle = LastOutputLine
-                                OutputLines(LastOutputLine) = ",!VEHICLE"
-                                OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""""" & ",""""" & ""
-                            Else
-                                RequiredAccessLevel = PGTchangevalue.IsMenuChangeOK(MenuData.MenuItems(WriteThisModelIndex).SpecialCode)
-                                OutputLines(LastOutputLine) = PGTchangevalue.RequiredAccessLevelMostRecent.ToString
-                                OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""" & MessageStr & """"
-                                MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 203)
-                                OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""" & MessageStr & """"
-                                MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 303)
-                                OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""" & MessageStr & """"
-                            End If
-                        End If
-                        MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 103)
-                        MessageStr = MessageStr.Trim
-                        OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""" & MessageStr & """"
-                    End If
-                    WriteThisModelIndex = WriteThisModelIndex + 1
-                Loop
+            If WriteThisModelIndex < MenuData.MenuSectionStart(3) Then
+                WriteThisModelIndex = MenuData.MenuSectionStart(3)
             End If
+            Do While WriteThisModelIndex <= MenuData.MenuSectionEnd(3)
+                LastOutputLine = LastOutputLine + 1
+                MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 102)
+                MessageStr = MessageStr.Trim
+                If MessageStr = "" Then
+                    LastOutputLine = LastOutputLine - 1 ' not even a line
+                Else
+                    ' The setup section reuses rows the same way as the adjustment section.
+                    ' The model and vehicle rows get their own headers, so the model row ends
+                    ' up as a line of model numbers heading each value column.
+                    If OutputLines(LastOutputLine) = "" Then
+                        If MenuData.MenuItems(WriteThisModelIndex).AddrStart = MenuData.AddrModel Then
+                            OutputLineModel = LastOutputLine
+                            OutputLines(LastOutputLine) = "ACCESSLEVEL,!MODEL"
+                            OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""MIN"",""MAX"""
+                        ElseIf MenuData.MenuItems(WriteThisModelIndex).AddrStart = MenuData.AddrCustomer Then
+                            OutputLineVehicle = LastOutputLine
+                            OutputLines(LastOutputLine) = ",!VEHICLE"
+                            OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""""" & ",""""" & ""
+                        Else
+                            PGTchangevalue.IsMenuChangeOK(MenuData.MenuItems(WriteThisModelIndex).SpecialCode)
+                            OutputLines(LastOutputLine) = PGTchangevalue.RequiredAccessLevelMostRecent.ToString
+                            OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""" & MessageStr & """"
+                            MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 203)
+                            OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""" & MessageStr & """"
+                            MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 303)
+                            OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""" & MessageStr & """"
+                        End If
+                    End If
+                    MessageStr = PGTmenus.UpdateThisMenuValue(WriteThisModelIndex, 103)
+                    MessageStr = MessageStr.Trim
+                    OutputLines(LastOutputLine) = OutputLines(LastOutputLine) & ",""" & MessageStr & """"
+                End If
+                WriteThisModelIndex = WriteThisModelIndex + 1
+            Loop
             WriteThisModelState = 4
             WriteThisModelIndex = 0
         End If
