@@ -1,7 +1,6 @@
 Option Explicit On
 Option Strict On
 
-Imports GenericHid.Usb
 Imports System.Runtime.InteropServices.Marshal
 Imports System
 Imports System.Timers
