@@ -166,7 +166,7 @@ Partial Friend Class FrmMain
             ' number. Only 1..2000 is refreshed.
             treenum = CInt(t.Tag)
             If (treenum > 0 And treenum <= MaximumMenus) Then  'UPPED 09/12/22
-                treestring = UpdateThisMenuValue(CInt(t.Tag), 0)
+                treestring = UpdateThisMenuValue(treenum, 0)
                 ' An empty result leaves the old text in place.
                 If treestring <> "" Then
                     If (USERflag) Then
