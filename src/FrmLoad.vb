@@ -645,7 +645,7 @@ Public Class FrmLoad
         For Each entry In LstLoad.Items
             clipboardtext &= CStr(entry) & vbCrLf
         Next
-        PGFLASHputinclipboard = clipboardtext
+        ClipboardTextPending = clipboardtext
     End Sub
 
     ''' <summary>

@@ -241,9 +241,9 @@ Partial Friend Class FrmMain
 			lblDebugState.Text = "STATE:" & EZCOMMSstate.ToString
 		End If
 
-		If PGFLASHputinclipboard <> "" Then
-			Clipboard.SetText(PGFLASHputinclipboard)
-			PGFLASHputinclipboard = ""
+		If ClipboardTextPending <> "" Then
+			Clipboard.SetText(ClipboardTextPending)
+			ClipboardTextPending = ""
 		End If
 		If ChartImageCopy Then
 			ChartImageCopy = False

@@ -34,7 +34,7 @@ Public Class FrmPGFLASH
             ' Every line, including the last, ends with CRLF.
             fileitem &= item & vbCrLf
         Next
-        PGFLASHputinclipboard = fileitem
+        ClipboardTextPending = fileitem
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click

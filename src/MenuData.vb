@@ -29,7 +29,7 @@ Module MenuData
     Public LOADfilename As String
     Public LOADdragdropflag As Boolean = False
 
-    Public PGFLASHputinclipboard As String = ""
+    Public ClipboardTextPending As String = ""
     Public PGFLASHdragdropflag As Boolean = False
     Public PGFLASHfilename As String
     Public PGFLASHfiledate As Date
